@@ -33,6 +33,15 @@ Partial Public Class fgMouseEvents
         AddHandler Ctrl.MouseDown, AddressOf Ctrl_MouseDown
     End Sub
 
+    Private Sub Ctrl_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' Only a left-button press starts a drag, holding the grab offset inside the control.
+        If e.Button <> MouseButtons.Left Then Exit Sub
+        pt = New Point(e.X, e.Y)
+        MousPosX = e.X
+        MousPosY = e.Y
+        RaiseEvent MouseDown(fgMouseDown, Nothing)
+    End Sub
+
     Private Sub Ctrl_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Ctrl.MouseMove
         If pt = Point.Empty Then Exit Sub
         'Default/Standard Position

@@ -83,7 +83,7 @@ Public Class fgSystemIo
             End If
             astrFiles = System.IO.Directory.GetFiles(sourcePath)
             For i = 0 To astrFiles.Length - 1
-                strFileName = astrFiles(i).Substring(astrFiles(i).LastIndexOf("\") + 1)
+                strFileName = System.IO.Path.GetFileName(astrFiles(i))
                 ' With bOverWrite False, files already present in the target are skipped.
                 If bOverWrite = True Or System.IO.File.Exists(destPath & "\" & strFileName) = False Then
                     System.IO.File.Copy(astrFiles(i), destPath & "\" & strFileName, True)
@@ -95,7 +95,7 @@ Public Class fgSystemIo
                     ' This skips the target when it lies inside the source, so the copy is not
                     ' copied into itself. The paths are compared as plain strings.
                     If astrFolders(i) <> destPath Then
-                        strFolderName = astrFolders(i).Substring(astrFolders(i).LastIndexOf("\") + 1)
+                        strFolderName = System.IO.Path.GetFileName(astrFolders(i))
                         ' Deeper levels always include subfolders.
                         DirCopy(astrFolders(i), destPath & "\" & strFolderName, True, bOverWrite)
                     End If

@@ -59,6 +59,7 @@ Public Class Listview : Implements IDisposable
         ' Events pass an object array {this instance, event name} as sender and Nothing as
         ' EventArgs, so handlers must cast sender to Object().
         eventDoubleClick = New Object() {Me, "DoubleClick"}
+        eventFocused = New Object() {Me, "Focused"}
         '//Contextmenü
         ContextMenu1 = New ContextMenu
         LV.ContextMenu = ContextMenu1
@@ -91,7 +92,7 @@ Public Class Listview : Implements IDisposable
     End Sub
 
     Private Sub Lv_Focused(ByVal sender As Object, ByVal e As EventArgs) _
-            Handles Me.Focused
+            Handles LV.GotFocus
 
         RaiseEvent Focused(eventFocused, Nothing)
 
