@@ -132,6 +132,8 @@ namespace Dbasic
 					if (System.Environment.OSVersion.Platform != System.PlatformID.WinCE)
 						cPPC = "false";
 				}
+				else if (b4pdir.StartsWith("file:"))
+					b4pdir = b4pdir.Remove(0, 5);
 				initialize();
 				_globals();
 				_app_start();
