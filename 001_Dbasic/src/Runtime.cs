@@ -98,17 +98,20 @@ namespace Dbasic
 
 		public int DirSearch(string arrayListName, string path, string pattern)
 		{
-			return Fill(arrayListName, Directory.GetDirectories(path, pattern));
+			return Fill(arrayListName, path, Directory.GetDirectories(path, pattern));
 		}
 
 		public int FileSearch(string arrayListName, string path, string pattern)
 		{
-			return Fill(arrayListName, Directory.GetFiles(path, pattern));
+			return Fill(arrayListName, path, Directory.GetFiles(path, pattern));
 		}
 
-		private int Fill(string arrayListName, string[] found)
+		// Each one found is the folder searched and its name, as the device writes them ("\folder\name").
+		private int Fill(string arrayListName, string path, string[] found)
 		{
-			((ArrayList)program.htControls[arrayListName]).AddRange(found);
+			string folder = path.EndsWith("\\") || path.EndsWith("/") ? path : path + "\\";
+			foreach (string entry in found)
+				((ArrayList)program.htControls[arrayListName]).Add(folder + Path.GetFileName(entry));
 			return found.Length;
 		}
 	}

@@ -30,7 +30,7 @@ namespace DbasicTests
 			Assert.Equal(new[] { "demo-user", "default" }, File.ReadAllLines(Sett));
 
 			File.WriteAllLines(Sett, new[] { "someone", "secret" });
-			ProgramRun.Start(run => Steps(() =>
+			ProgramRun.Start(run => Steps.After(() =>
 			{
 				Assert.Equal("someone", run.Control<TextBox>("logintext").Text);
 				Assert.Equal("secret", run.Control<TextBox>("passtext").Text);
@@ -57,22 +57,11 @@ namespace DbasicTests
 			Assert.Equal(new System.Drawing.Rectangle(5 * scale, 5 * scale, 230 * scale, 225 * scale), run.Control<Control>("histlist").Bounds);
 		}
 
-		// Steps that run once the main form is up.
-		private static IEnumerable<Func<bool>> Steps(params Action[] actions)
-		{
-			yield return () => Application.OpenForms.OfType<CEnhancedForm>().Any(f => f.Visible);
-			foreach (Action action in actions)
-			{
-				action();
-				yield return () => true;
-			}
-		}
-
 		[Fact]
 		public void SettingsAreWrittenWhenTheirFormCloses()
 		{
 			File.Delete(Sett);
-			ProgramRun.Start(run => Steps(
+			ProgramRun.Start(run => Steps.After(
 				() => Menu(run, "Меню", "Настройки").PerformClick(),
 				() =>
 				{
@@ -92,7 +81,7 @@ namespace DbasicTests
 		[Fact]
 		public void ZipBoxTogglesTheZipName()
 		{
-			ProgramRun.Start(run => Steps(
+			ProgramRun.Start(run => Steps.After(
 				() => run.Click("zipcheck"),
 				() => Assert.False(run.Control<TextBox>("zipname").Enabled),
 				() => run.Click("zipcheck"),
@@ -103,7 +92,7 @@ namespace DbasicTests
 		public void HistoryShowsCopiesAndClearsTheUrls()
 		{
 			File.WriteAllLines(History, new[] { "http://a/1", "http://a/2" });
-			ProgramRun.Start(run => Steps(
+			ProgramRun.Start(run => Steps.After(
 				() => Menu(run, "Меню", "История").PerformClick(),
 				() =>
 				{
@@ -132,7 +121,7 @@ namespace DbasicTests
 		[Fact]
 		public void CopyPutsTheUrlOnTheClipboard()
 		{
-			ProgramRun.Start(run => Steps(
+			ProgramRun.Start(run => Steps.After(
 				() => run.Control<TextBox>("urltext").Text = "http://demo-user.narod.ru/upload/1.zip",
 				() => run.Click("bcopy"),
 				() => Assert.Equal("http://demo-user.narod.ru/upload/1.zip", Clipboard.GetText())));
@@ -141,7 +130,7 @@ namespace DbasicTests
 		[Fact]
 		public void ExitClosesTheProgram()
 		{
-			ProgramRun run = ProgramRun.Start(r => Steps(() => Menu(r, "Выйти").PerformClick()));
+			ProgramRun run = ProgramRun.Start(r => Steps.After(() => Menu(r, "Выйти").PerformClick()));
 			Assert.True(run.Program.quitFlag);
 			Assert.Empty(run.Program.htControls);
 		}
@@ -149,7 +138,7 @@ namespace DbasicTests
 		[Fact]
 		public void UploadWithNoFileAsksForOne()
 		{
-			ProgramRun run = ProgramRun.Start(r => Steps(
+			ProgramRun run = ProgramRun.Start(r => Steps.After(
 				() => r.Click("bupload"),
 				() => Assert.False(r.Control<Control>("lstatus").Visible)));
 			Assert.Equal(new[] { "Выберите файл!" }, run.Messages);

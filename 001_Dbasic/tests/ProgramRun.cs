@@ -100,4 +100,18 @@ namespace DbasicTests
 			return run;
 		}
 	}
+
+	public static class Steps
+	{
+		// Actions that run one after another once the main form is up.
+		public static IEnumerable<Func<bool>> After(params Action[] actions)
+		{
+			yield return () => Application.OpenForms.OfType<CEnhancedForm>().Any(f => f.Visible);
+			foreach (Action action in actions)
+			{
+				action();
+				yield return () => true;
+			}
+		}
+	}
 }
