@@ -121,6 +121,15 @@ namespace DbasicTests
 				() =>
 				{
 					Assert.Equal(4, Rows(r).Length);
+					DoubleClick(r, "sub");
+				},
+				() => r.Click("bdirup"),
+				() => Assert.Equal(4, Rows(r).Length),
+				() => r.Click("bcoren"),
+				() =>
+				{
+					Assert.Equal("\\", r.Control<TextBox>("browsetext").Text);
+					OpenFolder(r);
 					Choose(r, "a", "b", "sub");
 				},
 				() =>
@@ -171,6 +180,19 @@ namespace DbasicTests
 				archive.Entries.Single(e => e.Name == "a.txt").Open().CopyTo(a);
 				Assert.Equal(big, a.ToArray());
 			}
+		}
+
+		[Fact]
+		public void UploadStopsAtTheStageThatTheServerRefuses()
+		{
+			StartServers();
+			File.WriteAllLines(ProgramRun.FilePath("sett.dat"), new[] { "tester", "wrong" });
+			ProgramRun run = ProgramRun.Start(r => Steps.After(
+				() => OpenFolder(r),
+				() => Choose(r, "a"),
+				() => r.Click("bupload")).Concat(new Func<bool>[] { () => !r.Control<Control>("lstatus").Visible }));
+			Assert.StartsWith("PASS Error: 530", Assert.Single(run.Messages));
+			Assert.Empty(Directory.GetFiles(Path.Combine(folder, "ftp", "upload")));
 		}
 
 		[Fact]
