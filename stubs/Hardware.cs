@@ -5,7 +5,7 @@ namespace System
 	{
 		public void SetClipboardData(string text)
 		{
-			System.Windows.Forms.Clipboard.SetText(text);
+			System.Windows.Forms.Clipboard.SetDataObject(text, true);
 		}
 	}
 }
