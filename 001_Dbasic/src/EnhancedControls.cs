@@ -15,7 +15,6 @@ namespace Dbasic.EnhancedControls
 	public class CEnhancedForm : Form, IEnhancedControl
 	{
 		private readonly b4p program;
-		private readonly Bitmap background;
 		public string name;
 		// Draws on the form's background.
 		public Graphics graphics;
@@ -26,9 +25,8 @@ namespace Dbasic.EnhancedControls
 			// Forms fill the screen, as on the device.
 			StartPosition = FormStartPosition.Manual;
 			Bounds = Screen.PrimaryScreen.Bounds;
-			background = new Bitmap(Width, Height);
-			graphics = Graphics.FromImage(background);
-			BackgroundImage = background;
+			BackgroundImage = new Bitmap(Width, Height);
+			graphics = Graphics.FromImage(BackgroundImage);
 		}
 
 		public Bitmap MyBitmap

@@ -110,8 +110,9 @@ namespace Dbasic
 		private int Fill(string arrayListName, string path, string[] found)
 		{
 			string folder = path.EndsWith("\\") || path.EndsWith("/") ? path : path + "\\";
+			ArrayList list = (ArrayList)program.htControls[arrayListName];
 			foreach (string entry in found)
-				((ArrayList)program.htControls[arrayListName]).Add(folder + Path.GetFileName(entry));
+				list.Add(folder + Path.GetFileName(entry));
 			return found.Length;
 		}
 	}
