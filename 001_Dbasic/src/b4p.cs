@@ -855,6 +855,7 @@ private string _sett_close()
 }private string _bhistclose_click()
 		 {
 			try{
+		_histlist.Items.Clear();
 		_phist.Visible = bool.Parse("false".ToLower(cul));
 		_mhist.Checked = bool.Parse("false".ToLower(cul));
 			return "";

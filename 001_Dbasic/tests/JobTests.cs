@@ -109,6 +109,7 @@ namespace DbasicTests
 				() => run.Click("bhistclose"),
 				() => Assert.False(run.Control<Panel>("phist").Visible),
 				() => Menu(run, "Меню", "История").PerformClick(),
+				() => Assert.Equal(new object[] { "http://a/1", "http://a/2" }, run.Control<ListBox>("histlist").Items.Cast<object>()),
 				() => run.Click("bhistclear"),
 				() =>
 				{
