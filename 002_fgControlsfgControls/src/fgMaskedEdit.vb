@@ -91,10 +91,11 @@ Public Class fgMaskedEdit
         ind = Ctrl.SelectionStart
         If sep = 0 And ind <= Ctrl.Text.Length - 1 Then
             ' Steps past fixed separators so the character lands on the next input slot. With
-            ' mask "00/00" and the caret at 2, it moves to 3.
+            ' mask "00/00" and the caret at 2, it moves to 3. Past a separator that ends the mask
+            ' there is no slot, and the key is dropped.
             Do While InStr("/-.()", Ctrl.Text.Substring(ind, 1), CompareMethod.Text) >= 1
                 ind = ind + 1
-                If ind = Ctrl.Text.Length Then Exit Do
+                If ind = Ctrl.Text.Length Then Exit Sub
             Loop
             If IsKeyValid(e.KeyChar, ind) Then
                 ' Replaces the placeholder instead of inserting, which keeps the text length

@@ -68,8 +68,9 @@ Partial Public Class fgMouseEvents
         ' right and bottom edges visible.
         Dim form As New Rectangle(0, 0, Ctrl.Width - 1, Ctrl.Height - 1)
         If xBorder Then
-            Dim pen As New Pen(Color.Black, 1)
-            e.Graphics.DrawRectangle(pen, form)
+            Using pen As New Pen(Color.Black, 1)
+                e.Graphics.DrawRectangle(pen, form)
+            End Using
         End If
     End Sub
 

@@ -15,7 +15,7 @@ Public Class fgSystemIo
     ''' <summary>
     ''' Running total for DirLength, shared per instance, so calls on one instance must not overlap.
     ''' </summary>
-    Private cDirLength As Integer
+    Private cDirLength As Long
     Public Sub New()
         MyBase.New()
     End Sub
@@ -96,8 +96,8 @@ Public Class fgSystemIo
                     ' copied into itself. The paths are compared as plain strings.
                     If astrFolders(i) <> destPath Then
                         strFolderName = System.IO.Path.GetFileName(astrFolders(i))
-                        ' Deeper levels always include subfolders.
-                        DirCopy(astrFolders(i), destPath & "\" & strFolderName, True, bOverWrite)
+                        ' Deeper levels always include subfolders. A failure there fails the copy.
+                        If Not DirCopy(astrFolders(i), destPath & "\" & strFolderName, True, bOverWrite) Then Return False
                     End If
                 Next i
             End If
@@ -152,10 +152,9 @@ Public Class fgSystemIo
     End Function
 
     ''' <summary>
-    ''' The total is an Integer. A sum above Integer.MaxValue throws OverflowException from the
-    ''' Long-to-Integer conversion.
+    ''' The total is a Long, so folders above 2 GB are measured too.
     ''' </summary>
-    Public Function DirLength(ByVal FullName As String, ByVal bSubFolder As Boolean) As Integer
+    Public Function DirLength(ByVal FullName As String, ByVal bSubFolder As Boolean) As Long
         Dim oDir As New System.IO.DirectoryInfo(FullName)
         cDirLength = 0
         Rekursiv(oDir, bSubFolder)

@@ -38,13 +38,13 @@ Public Class fgTextBox
             ' Digits, backspace (8) and Enter (13) pass unchanged.
             Select Case Asc(e.KeyChar)
                 Case 48 To 57, 8, 13
-                ' Minus is allowed only at the start or when it replaces the whole text. It is
-                ' always blocked when bAllowNegative is False.
+                ' Minus is allowed only at the start, where no minus follows it, or when it
+                ' replaces the whole text. It is always blocked when bAllowNegative is False.
                 Case 45 '--Minus
                     e.Handled = True
                     If bAllowNegative Then
                         '--If on first position or Textselection over full text
-                        If .SelectionStart = 0 OrElse .SelectionLength = .TextLength Then
+                        If .SelectionStart = 0 AndAlso Mid(.Text, .SelectionLength + 1, 1) <> "-" OrElse .SelectionLength = .TextLength Then
                             e.Handled = False
                         End If
                     End If
@@ -256,8 +256,9 @@ Public Class fgTextBox
                 ' allowed.
                 Check_NumericKey(Ctrl, e)
             ElseIf boOnlyLetter Then
-                ' Only ASCII A-Z and a-z pass, so accented letters are refused.
-                If Asc(e.KeyChar) > 64 And Asc(e.KeyChar) < 91 Or Asc(e.KeyChar) > 96 And Asc(e.KeyChar) < 123 Then
+                ' Only ASCII A-Z and a-z, backspace (8) and Enter (13) pass, so accented letters are
+                ' refused.
+                If Asc(e.KeyChar) > 64 And Asc(e.KeyChar) < 91 Or Asc(e.KeyChar) > 96 And Asc(e.KeyChar) < 123 Or Asc(e.KeyChar) = 8 Or Asc(e.KeyChar) = 13 Then
                     e.Handled = False
                 Else
                     e.Handled = True

@@ -34,12 +34,13 @@ Public Class fgToolbar
     End Sub
 
     ''' <summary>
-    ''' Only the toolbar is disposed here. il is not.
+    ''' The toolbar and its image list il are disposed here.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not tb Is Nothing Then
             tb.Dispose()
         End If
+        il.Dispose()
     End Sub
 
     Public Overloads Sub Refresh()

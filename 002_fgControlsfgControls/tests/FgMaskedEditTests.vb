@@ -16,6 +16,11 @@ Public Class FgMaskedEditTests
         Assert.Equal("12/3_", box.Text)
         Assert.Equal("False", edit.Valid)
         Assert.Equal("", edit.Value)
+
+        edit.SetMaske = "(00)"
+        box.SelectionStart = 1
+        Input.Type(box, "123")
+        Assert.Equal("(12)", box.Text)
     End Sub
 
     <Fact>

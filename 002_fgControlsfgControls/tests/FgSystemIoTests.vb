@@ -54,5 +54,14 @@ Public Class FgSystemIoTests
         Assert.False(io.DirDel(root & "\moved", False))
         Assert.True(io.DirDel(root & "\moved", True))
         Assert.False(Directory.Exists(root & "\moved"))
+
+        Directory.CreateDirectory(root & "\taken")
+        File.WriteAllText(root & "\taken\sub", "a file where the subfolder goes")
+        Assert.False(io.DirCopy(root & "\src", root & "\taken"))
+        Directory.CreateDirectory(root & "\big")
+        Using huge As New FileStream(root & "\big\huge.bin", FileMode.Create)
+            huge.SetLength(3L << 30)
+        End Using
+        Assert.Equal(3L << 30, io.DirLength(root & "\big", False))
     End Sub
 End Class

@@ -58,13 +58,13 @@ Public Class FgTextBoxTests
         wrapper.OnlyNumber = True
         wrapper.OnlyLetter = True
         Assert.False(wrapper.OnlyNumber)
-        Input.Type(box, "aZ1é-")
-        Assert.Equal("aZ", box.Text)
+        Input.Type(box, "aZ1é-" & ChrW(8))
+        Assert.Equal("a", box.Text)
 
         wrapper.OnlyDecimal = True
         Assert.False(wrapper.OnlyLetter)
         wrapper.OnlyDecimal = False
         Input.Type(box, "1é")
-        Assert.Equal("aZ1é", box.Text)
+        Assert.Equal("a1é", box.Text)
     End Sub
 End Class
