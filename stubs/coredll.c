@@ -1,7 +1,8 @@
 /* Stand-in for coredll, the Windows CE system library of the device, which is not here.
  * It holds only the calls the Listview library makes, so that the list runs under Mono:
- * GetWindowLong/SetWindowLong keep a window's values, and SHGetFileInfo hands out a blank
- * placeholder icon made by libgdiplus (under Mono an icon handle is a libgdiplus bitmap). */
+ * GetWindowLong/SetWindowLong keep a window's values, SHGetFileInfo hands out a blank
+ * placeholder icon made by libgdiplus (under Mono an icon handle is a libgdiplus bitmap), and
+ * DestroyIcon frees it. */
 #include <dlfcn.h>
 #include <stdint.h>
 #include <string.h>
@@ -48,16 +49,28 @@ typedef struct {
     char szTypeName[80];
 } SHFILEINFO;
 
-intptr_t SHGetFileInfo(const char *path, uint32_t attributes, SHFILEINFO *info, uint32_t size, uint32_t flags)
+static void *gdiplus_function(const char *name)
 {
-    typedef int (*create_bitmap)(int, int, int, int, unsigned char *, void **);
     void *gdiplus = dlopen("libgdiplus.so", RTLD_LAZY);
     if (!gdiplus)
         gdiplus = dlopen("libgdiplus.so.0", RTLD_LAZY);
-    create_bitmap create = gdiplus ? (create_bitmap)dlsym(gdiplus, "GdipCreateBitmapFromScan0") : 0;
+    return gdiplus ? dlsym(gdiplus, name) : 0;
+}
+
+intptr_t SHGetFileInfo(const char *path, uint32_t attributes, SHFILEINFO *info, uint32_t size, uint32_t flags)
+{
+    typedef int (*create_bitmap)(int, int, int, int, unsigned char *, void **);
+    create_bitmap create = (create_bitmap)gdiplus_function("GdipCreateBitmapFromScan0");
     int side = (flags & SHGFI_SMALLICON) ? 16 : 32;
     memset(info, 0, size < sizeof(SHFILEINFO) ? size : sizeof(SHFILEINFO));
     if (!create || create(side, side, 0, PIXEL_FORMAT_32BPP_ARGB, 0, &info->hIcon) != 0)
         return 0;
     return 1;
+}
+
+int DestroyIcon(void *icon)
+{
+    typedef int (*dispose_image)(void *);
+    dispose_image dispose = (dispose_image)gdiplus_function("GdipDisposeImage");
+    return dispose && dispose(icon) == 0;
 }

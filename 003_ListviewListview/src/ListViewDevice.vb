@@ -47,33 +47,45 @@ Public Class LvSysImageList
 
     End Function
 
+    ''' <summary>
+    ''' Each icon is handed on as a copy, and the shell's handle is destroyed with this.
+    ''' </summary>
+    <System.Runtime.InteropServices.DllImport("coredll.dll")> _
+    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
+
+    End Function
+
 
     Public Function GetSystemIconSmall(ByVal file As String) As Icon
         Dim result As IntPtr
         Dim fi As New SHFILEINFO()
         result = SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_SMALLICON)
-        Return Icon.FromHandle(fi.hIcon)
+        GetSystemIconSmall = Icon.FromHandle(fi.hIcon).Clone()
+        DestroyIcon(fi.hIcon)
     End Function
 
     Public Function GetSystemIconLarge(ByVal file As String) As Icon
         Dim result As IntPtr
         Dim fi As New SHFILEINFO()
         result = SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_LARGEICON)
-        Return Icon.FromHandle(fi.hIcon)
+        GetSystemIconLarge = Icon.FromHandle(fi.hIcon).Clone()
+        DestroyIcon(fi.hIcon)
     End Function
 
     Public Function GetSystemIconSmallSelected(ByVal file As String) As Icon
         Dim result As IntPtr
         Dim fi As New SHFILEINFO()
         result = SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_SMALLICON Or SHGFI_SELECTICON)
-        Return Icon.FromHandle(fi.hIcon)
+        GetSystemIconSmallSelected = Icon.FromHandle(fi.hIcon).Clone()
+        DestroyIcon(fi.hIcon)
     End Function
 
     Public Function GetSystemIconLargeSelected(ByVal file As String) As Icon
         Dim result As IntPtr
         Dim fi As New SHFILEINFO()
         result = SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_LARGEICON Or SHGFI_SELECTICON)
-        Return Icon.FromHandle(fi.hIcon)
+        GetSystemIconLargeSelected = Icon.FromHandle(fi.hIcon).Clone()
+        DestroyIcon(fi.hIcon)
     End Function
 
     ''' <summary>

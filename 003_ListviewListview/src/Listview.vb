@@ -142,70 +142,79 @@ Public Class Listview : Implements IDisposable
         Dim c As Char = Chr(34)
 
         CursorBusy(True)
-        '// Header vorhanden
-        If HeaderExist Then
-            ' With HeaderExist the first line is always consumed as the header, even when
-            ' CreateColumns is False.
-            strs = x.ReadLine
-            If CreateColumns Then
-                '// Spalten hinzufügen
-                strZeile = strs.Split(Separator)
-                For i = 0 To UBound(strZeile)
-                    ' Header columns get width -3 and the AddColumn defaults for alignment,
-                    ' sorting and type.
-                    AddColumn(strZeile(i), -3)
-                Next
-            End If
-        End If
-
-        LV.BeginUpdate()
-        ' An empty line still splits into one empty piece and adds a row with an empty first cell.
-        Do
-            strs = x.ReadLine
-            '// eingelesene Zeile in strings auftrennen
-            If strs IsNot Nothing Then
-                strZeile = strs.Split(Separator)
-                ' Sized to the raw piece count, before any merging.
-                ReDim strings(UBound(strZeile))
-
-                i = 0 : ii = 0
-                Do
-                    p = InStr(strZeile(i), c, CompareMethod.Text)
-                    ' With a comma separator, a piece holding a double quote is joined to the next
-                    ' piece and every quote is stripped, so a,"b,c",d gives the cells a, b,c and
-                    ' d. With any other separator, quotes are kept as read.
-                    If p = 0 Or Separator <> "," Then
-                        strings(ii) = strZeile(i)
-                    Else
-                        '// Anführungszeichen entfernen
-                        strings(ii) = Replace(strZeile(i) & Separator & strZeile(i + 1), c, "")
-                        ' Skips the piece just merged, so ii falls one behind i for each merge.
-                        i = i + 1
-                    End If
-                    ii = ii + 1
-                    i = i + 1
-                Loop Until i > UBound(strZeile)
-
-                '// Zeile Zusammensetzen
-                With LV.Items.Add(New ListViewItem(strings(0)))
-                    ' Cells beyond the existing columns are dropped, and a row with fewer cells
-                    ' gets fewer subitems. Without columns only the first cell is kept.
-                    For ii = 1 To LV.Columns.Count - 1
-                        If ii <= UBound(strings) Then
-                            .SubItems.Add(strings(ii))
-                        End If
+        ' A failure while reading still closes the file, ends the update and resets the cursor.
+        Try
+            '// Header vorhanden
+            If HeaderExist Then
+                ' With HeaderExist the first line is always consumed as the header, even when
+                ' CreateColumns is False.
+                strs = x.ReadLine
+                If CreateColumns Then
+                    '// Spalten hinzufügen
+                    strZeile = strs.Split(Separator)
+                    For i = 0 To UBound(strZeile)
+                        ' Header columns get width -3 and the AddColumn defaults for alignment,
+                        ' sorting and type.
+                        AddColumn(strZeile(i), -3)
                     Next
-                End With
+                End If
             End If
 
-        Loop Until strs Is Nothing
-        x.Close()
+            LV.BeginUpdate()
+            ' An empty line still splits into one empty piece and adds a row with an empty first cell.
+            Do
+                strs = x.ReadLine
+                '// eingelesene Zeile in strings auftrennen
+                If strs IsNot Nothing Then
+                    strZeile = strs.Split(Separator)
+                    ' Sized to the raw piece count, before any merging.
+                    ReDim strings(UBound(strZeile))
 
-        ' Shading runs before EndUpdate, so the list repaints once with the final colors.
-        ZeileEinfarben(Color1, Color2)
-        LV.EndUpdate()
+                    i = 0 : ii = 0
+                    Do
+                        p = InStr(strZeile(i), c, CompareMethod.Text)
+                        ' With a comma separator, a piece that begins with a double quote is joined
+                        ' to the next pieces until its quotes pair up; the enclosing quotes are
+                        ' stripped and doubled ones become one, so a,"b,c",d gives the cells a, b,c
+                        ' and d. With any other separator, quotes are kept as read.
+                        If p <> 1 Or Separator <> "," Then
+                            strings(ii) = strZeile(i)
+                        Else
+                            '// Anführungszeichen entfernen
+                            strings(ii) = strZeile(i)
+                            ' Each piece merged is skipped, so ii falls behind i.
+                            Do While (Len(strings(ii)) - Len(Replace(strings(ii), c, ""))) Mod 2 = 1 And i < UBound(strZeile)
+                                i = i + 1
+                                strings(ii) = strings(ii) & Separator & strZeile(i)
+                            Loop
+                            strings(ii) = Replace(Mid(strings(ii), 2, Len(strings(ii)) - 2), c & c, c)
+                        End If
+                        ii = ii + 1
+                        i = i + 1
+                    Loop Until i > UBound(strZeile)
 
-        CursorBusy(False)
+                    '// Zeile Zusammensetzen
+                    With LV.Items.Add(New ListViewItem(strings(0)))
+                        ' Cells beyond the existing columns are dropped, and a row with fewer cells
+                        ' gets fewer subitems. Without columns only the first cell is kept.
+                        For ii = 1 To LV.Columns.Count - 1
+                            If ii <= UBound(strings) Then
+                                .SubItems.Add(strings(ii))
+                            End If
+                        Next
+                    End With
+                End If
+
+            Loop Until strs Is Nothing
+        Finally
+            x.Close()
+
+            ' Shading runs before EndUpdate, so the list repaints once with the final colors.
+            ZeileEinfarben(Color1, Color2)
+            LV.EndUpdate()
+
+            CursorBusy(False)
+        End Try
 
     End Sub
 
@@ -263,9 +272,8 @@ Public Class Listview : Implements IDisposable
 
             For Each LvItem As ListViewItem In LV.Items
                 For col = 0 To colsTotal - 1
-                    ' Every row must have a subitem for each column, because SubItems(col) is read
-                    ' for all of them.
-                    sb.Append(Word(LvItem.SubItems(col).Text, problemChars, sep))
+                    ' A row with fewer subitems than columns gets empty cells for the rest.
+                    sb.Append(Word(If(col < LvItem.SubItems.Count, LvItem.SubItems(col).Text, ""), problemChars, sep))
                 Next
                 '// Neue Zeile anfügen
                 sb.Chars(sb.Length - 1) = ControlChars.Cr
@@ -311,8 +319,8 @@ Public Class Listview : Implements IDisposable
     Public Sub AddRow(ByVal ParamArray Celle() As String)
         Dim i As Integer = 0
 
-        ' At least two cells are needed, so a single cell adds no row.
-        If UBound(Celle) > 0 Then
+        ' At least one cell is needed, so a call without cells adds no row.
+        If UBound(Celle) >= 0 Then
             With LV.Items.Add(New ListViewItem(Celle(0)))
                 For i = 1 To LV.Columns.Count - 1
                     If i <= UBound(Celle) Then
@@ -489,9 +497,10 @@ Public Class Listview : Implements IDisposable
     Public Sub SelectRow(ByVal Row As Integer)
         Dim sel As Integer = Row
 
-        If sel > 0 Then
+        If sel >= 0 Then
             If LV.Items.Count > 0 Then
-                sel = LV.Items.Count - 1
+                ' A row past the end selects the last one.
+                If sel > LV.Items.Count - 1 Then sel = LV.Items.Count - 1
                 LV.Items.Item(selecteditem).Selected = False
                 LV.Items.Item(sel).Selected = True
                 '// Zeile nach unten sichtbar
@@ -719,9 +728,11 @@ Public Class Listview : Implements IDisposable
                     Dim StringText1 As String = Text1.ToUpper
                     Dim StringText2 As String = Text2.ToUpper
 
-                    ' Only the last character is read as the unit, scaled by powers of 1000. For
-                    ' example, 1.5K gives 1500 and 2M gives 2000000, so 900K sorts below 2M. Text
-                    ' without a B, K, M or G ending stays at 0.
+                    ' The last character, once the B of KB, MB or GB is dropped, is read as the
+                    ' unit, scaled by powers of 1000. For example, 1.5K gives 1500 and 2MB gives
+                    ' 2000000, so 900K sorts below 2M. Text without a B, K, M or G ending stays at 0.
+                    If StringText1 Like "*[KMG]B" Then StringText1 = StringText1.Remove(StringText1.Length - 1)
+                    If StringText2 Like "*[KMG]B" Then StringText2 = StringText2.Remove(StringText2.Length - 1)
                     Select Case Right(StringText1, 1)
                         Case "B"
                             Zahl1 = CDbl(StringText1.Replace("B", ""))
@@ -783,15 +794,16 @@ Public Class Listview : Implements IDisposable
 
     Public Property MultiSelect() As Boolean
         Get
-            Return LV.Capture
+            Return LV.MultiSelect
         End Get
         Set(ByVal value As Boolean)
-            LV.Capture = value
+            LV.MultiSelect = value
             Dim h As IntPtr = LV.Handle
             ' Reading Handle creates the native window if needed. The style is read, the
-            ' LVS_SINGLESEL bit (&H4) is cleared and the style is written back.
+            ' LVS_SINGLESEL bit (&H4) is cleared for True and set for False, and the style is
+            ' written back.
             Dim s As Integer = GetWindowLong(h, GWL_STYLE)
-            Call SetWindowLong(h, GWL_STYLE, (s And (Not LVS_SINGLESEL)))
+            Call SetWindowLong(h, GWL_STYLE, If(value, s And (Not LVS_SINGLESEL), s Or LVS_SINGLESEL))
         End Set
     End Property
 

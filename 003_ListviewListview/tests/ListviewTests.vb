@@ -32,19 +32,19 @@ Public Class ListviewTests
         Assert.Equal("Kind", list.ColName(2))
         Assert.Equal("", list.ColName(3))
 
-        list.AddRow("alone")
         list.AddRow("a", "1", "x", "dropped")
         list.AddRow("b", "2")
-        Assert.Equal(2, list.RowCount)
+        list.AddRow("alone")
+        Assert.Equal(3, list.RowCount)
         Assert.Equal(3, inner.Items(0).SubItems.Count)
         Assert.Equal("x", list.Cellget("KIND", 0))
         list.Cellset("size", 1, "20")
-        Assert.Equal({"1", "20"}, Column("Size"))
+        Assert.Equal("20", list.Cellget("Size", 1))
         list.ColWidthSet("name", 90)
         Assert.Equal(90, list.ColWidthget("Name"))
 
         list.RemoveRow(0)
-        Assert.Equal({"b"}, Column("Name"))
+        Assert.Equal({"b", "alone"}, Column("Name"))
         list.RemoveAllRows()
         Assert.Equal(0, list.RowCount)
         Assert.Equal(3, list.ColCount)
@@ -80,10 +80,10 @@ Public Class ListviewTests
         list.AddColumn("Size", , , True, types.Filesize)
         list.AddColumn("Count", , , True, types.Int)
         list.AddColumn("Date", , , True, types.cDateTime)
-        list.AddRow("b", "2K", "10", New DateTime(2020, 5, 1).ToString())
+        list.AddRow("b", "2KB", "10", New DateTime(2020, 5, 1).ToString())
         list.AddRow("c", "900B", "9", New DateTime(2021, 1, 1).ToString())
         list.AddRow("a", "1.5M", "100", New DateTime(2019, 12, 31).ToString())
-        list.AddRow("d", "1G", "-1", New DateTime(2020, 4, 30).ToString())
+        list.AddRow("d", "1GB", "-1", New DateTime(2020, 4, 30).ToString())
 
         list.SortColumn(0, True)
         Assert.Equal({"a", "b", "c", "d"}, Column("Name"))
@@ -117,10 +117,46 @@ Public Class ListviewTests
         Assert.Equal("a,b", loaded.Cellget("Name", 0))
         Assert.Equal("plain", loaded.Cellget("Note", 0))
 
+        Assert.Equal("say ""hi""", loaded.Cellget("Name", 1))
+        Assert.Equal("x", loaded.Cellget("Note", 1))
+
         list.LoadCSV(file, ","c, True, False)
         Assert.Equal(2, list.ColCount)
         Assert.Equal(4, list.RowCount)
+
+        list.AddRow("short")
+        list.SaveCSV(file, ","c, False)
+        Assert.EndsWith("x" & vbCrLf & "short," & vbCrLf, IO.File.ReadAllText(file))
+        IO.File.WriteAllText(file, "c,""d""" & vbCrLf)
+        loaded.LoadCSV(file, ","c, False, False)
+        Assert.Equal({"c", "d"}, {loaded.Cellget("Name", 2), loaded.Cellget("Note", 2)})
+
+        IO.File.WriteAllText(file, "")
+        Assert.ThrowsAny(Of Exception)(Sub() loaded.LoadCSV(file, ","c, True, True))
+        Assert.Equal(Cursors.Default, Cursor.Current)
+        IO.File.Open(file, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
         IO.File.Delete(file)
+    End Sub
+
+    <Fact>
+    Public Sub SelectRowSelectsOneRowUnlessMultiSelect()
+        list.AddColumn("Name")
+        For Each name In {"a", "b", "c"}
+            list.AddRow(name)
+        Next
+        Assert.False(list.MultiSelect)
+        list.SelectRow(1)
+        list.SelectRow(0)
+        Assert.Equal({0}, inner.SelectedIndices.Cast(Of Integer))
+        list.SelectRow(9)
+        Assert.Equal(2, list.SelectedRow)
+        inner.Items(0).Selected = True
+        Assert.Equal({0}, inner.SelectedIndices.Cast(Of Integer))
+
+        list.MultiSelect = True
+        Assert.True(list.MultiSelect)
+        inner.Items(2).Selected = True
+        Assert.Equal(2, list.SelectedIndicesCount())
     End Sub
 
     <Fact>
