@@ -231,6 +231,7 @@ namespace Dbasic
 						{
 							System.Windows.Forms.MessageBox.Show("CONNECT Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
 							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
 							_linfo.Visible = bool.Parse("false".ToLower(cul));
@@ -251,6 +252,7 @@ namespace Dbasic
 						{
 							System.Windows.Forms.MessageBox.Show("USER Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
 							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
 							_linfo.Visible = bool.Parse("false".ToLower(cul));
@@ -279,6 +281,7 @@ namespace Dbasic
 						{
 							System.Windows.Forms.MessageBox.Show("PASS Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
 							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
 							_linfo.Visible = bool.Parse("false".ToLower(cul));
@@ -298,6 +301,7 @@ namespace Dbasic
 						{
 							System.Windows.Forms.MessageBox.Show("CWD Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
 							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
 							_linfo.Visible = bool.Parse("false".ToLower(cul));
@@ -317,6 +321,7 @@ namespace Dbasic
 						{
 							System.Windows.Forms.MessageBox.Show("Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
 							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
 							_linfo.Visible = bool.Parse("false".ToLower(cul));
@@ -355,7 +360,10 @@ namespace Dbasic
 						if (CompareEqual(tR, "150") || CompareEqual(tR, "125"))
 						{
 							_twait.Enabled = bool.Parse("false".ToLower(cul));
-							_sendfile();
+							if (_sendfile() == "false")
+							{
+								return "";
+							}
 							if (_zipcheck.Checked.ToString(cul).ToLower(cul) == "true")
 							{
 								_urltext.Text = "http://" + var_slogin + "." + _adrestext.Items[(int)_adrestext.SelectedIndex].ToString().Replace("ftp.", "") + "/" + _foldertext.Text + "/" + _zipname.Text + ".zip";
@@ -382,6 +390,8 @@ namespace Dbasic
 						{
 							System.Windows.Forms.MessageBox.Show("STOR Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
 							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_client.Close();
+							_clientdata.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
 							_linfo.Visible = bool.Parse("false".ToLower(cul));
@@ -839,8 +849,8 @@ private string _sett_close()
 			{
 				if (_fileslist.Cellget("Тип", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))) != "DIR")
 				{
-					_filetext.Text = _filetext.Text + _browsetext.Text + _fileslist.Cellget("Имя", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))) + "." + _fileslist.Cellget("Тип", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))) + "\r\n";
-					_files.Add((_browsetext.Text + _fileslist.Cellget("Имя", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))) + "." + _fileslist.Cellget("Тип", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul)))));
+					_filetext.Text = _filetext.Text + _browsetext.Text + _fileslist.Cellget("Имя", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))) + (_fileslist.Cellget("Тип", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))) == "" ? "" : "." + _fileslist.Cellget("Тип", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul)))) + "\r\n";
+					_files.Add((_browsetext.Text + _fileslist.Cellget("Имя", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))) + (_fileslist.Cellget("Тип", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))) == "" ? "" : "." + _fileslist.Cellget("Тип", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))))));
 				}
 				else
 				{
@@ -962,6 +972,9 @@ private string _sett_close()
 			_linfo.Text = System.Math.Round((var_bytessent == "" ? 0 : Double.Parse(var_bytessent, cul)) / 1024, 0).ToString(cul) + "kb/" + System.Math.Round((var_prength == "" ? 0 : Double.Parse(var_prength, cul)) / 1024, 0).ToString(cul) + "kb         " + var_percent + "%";
 			_main.Refresh();
 		}
+			return "";
+}catch(Exception e1){ShowError(e1, "_sendfile"); return "false";}
+finally{
 		if (htStreams.Contains("f1"))
 		{
 			((IStream)htStreams["f1"]).Close();
@@ -974,8 +987,7 @@ private string _sett_close()
 		_lstatus.Visible = bool.Parse("false".ToLower(cul));
 		_client.Close();
 		_clientdata.Close();
-			return "";
-}catch(Exception e1){ShowError(e1, "_sendfile"); return "";}
+}
 }
 		private void initialize()
 		{

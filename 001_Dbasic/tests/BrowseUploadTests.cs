@@ -160,6 +160,52 @@ namespace DbasicTests
 			Assert.Equal(new[] { url }, File.ReadAllLines(ProgramRun.FilePath("history.txt")));
 		}
 
+		// pyftpdlib that resets the first data connection as the transfer starts, as a network that drops.
+		private const string CutFirstTransfer = @"import socket, struct, sys
+from pyftpdlib.authorizers import DummyAuthorizer
+from pyftpdlib.handlers import DTPHandler, FTPHandler
+from pyftpdlib.servers import FTPServer
+class Cut(DTPHandler):
+    first = [True]
+    def enable_receiving(self, type, cmd):
+        DTPHandler.enable_receiving(self, type, cmd)
+        if Cut.first.pop() if Cut.first else False:
+            self.socket.setsockopt(socket.SOL_SOCKET, socket.SO_LINGER, struct.pack('ii', 1, 0))
+            self.close()
+users = DummyAuthorizer()
+users.add_user('tester', 'secret', sys.argv[1], perm='elradfmw')
+FTPHandler.authorizer, FTPHandler.dtp_handler = users, Cut
+FTPServer(('127.0.0.1', 21), FTPHandler).serve_forever()
+";
+
+		[Fact]
+		public void UploadCutOffIsNotKeptAndTheNextOneGoesThrough()
+		{
+			File.WriteAllText(Path.Combine(folder, "cut.py"), CutFirstTransfer);
+			Start(21, Path.Combine(folder, "cut.py") + " " + Path.Combine(folder, "ftp"));
+			Start(80, "-m http.server 80 --bind 127.0.0.1 --directory " + folder);
+			string url = "http://tester.narod.ru/upload/a.txt";
+			ProgramRun run = ProgramRun.Start(r => Steps.After(
+				() => OpenFolder(r),
+				() => Choose(r, "a"),
+				() => r.Click("zipcheck"),
+				() => r.Click("bupload")).Concat(new Func<bool>[]
+				{
+					() => r.Messages.Count > 0 && (!r.Control<Control>("lstatus").Visible || r.Control<TextBox>("urltext").Text != ""),
+					() =>
+					{
+						Assert.Equal("", r.Control<TextBox>("urltext").Text);
+						Assert.Equal("", File.ReadAllText(ProgramRun.FilePath("history.txt")));
+						r.Click("bupload");
+						return true;
+					},
+					() => r.Control<TextBox>("urltext").Text == url,
+				}), errorShown: true);
+			Assert.StartsWith("An error occurred on sub _sendfile", Assert.Single(run.Messages));
+			Assert.Equal(big, File.ReadAllBytes(Path.Combine(folder, "ftp", "upload", "a.txt")));
+			Assert.Equal(new[] { url }, File.ReadAllLines(ProgramRun.FilePath("history.txt")));
+		}
+
 		[Fact]
 		public void UploadZipsTwoFiles()
 		{

@@ -38,7 +38,7 @@ namespace DbasicTests
 				typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(target, new object[] { EventArgs.Empty });
 		}
 
-		public static ProgramRun Start(Func<ProgramRun, IEnumerable<Func<bool>>> steps, int seconds = 30)
+		public static ProgramRun Start(Func<ProgramRun, IEnumerable<Func<bool>>> steps, int seconds = 30, bool errorShown = false)
 		{
 			ProgramRun run = new ProgramRun();
 			Exception failure = null;
@@ -96,7 +96,8 @@ namespace DbasicTests
 			if (failure != null)
 				throw new Exception("A step failed; messages: " + string.Join(" | ", run.Messages), failure);
 			Assert.NotNull(run.Program);
-			Assert.DoesNotContain(run.Messages, m => m.StartsWith("An error occurred"));
+			if (!errorShown)
+				Assert.DoesNotContain(run.Messages, m => m.StartsWith("An error occurred"));
 			return run;
 		}
 	}
