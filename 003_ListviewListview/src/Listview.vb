@@ -590,8 +590,15 @@ Public Class Listview : Implements IDisposable
             arr.Add(New SortWrapper(LV.Items(i), Column))
         Next
 
-        ' Sort using an IComparer
-        arr.Sort(0, arr.Count, New SortWrapper.SortComparer(header.ascending, header.ColType))
+        ' Sort using an IComparer. A cell that does not parse ends the update and resets the
+        ' cursor before the failure is passed on.
+        Try
+            arr.Sort(0, arr.Count, New SortWrapper.SortComparer(header.ascending, header.ColType))
+        Catch
+            LV.EndUpdate()
+            CursorBusy(False)
+            Throw
+        End Try
 
         ' Re-order the list items by first removing them all from
         ' the listview, then re-adding them in sorted order
@@ -714,8 +721,9 @@ Public Class Listview : Implements IDisposable
 
                 Dim Sw1 As SortWrapper = CType(x, SortWrapper)
                 Dim Sw2 As SortWrapper = CType(y, SortWrapper)
-                Text1 = Sw1.sortItem.SubItems(Sw1.sortColumn).Text
-                Text2 = Sw2.sortItem.SubItems(Sw2.sortColumn).Text
+                ' A row with fewer cells than columns reads an empty cell past its last one.
+                Text1 = If(Sw1.sortColumn < Sw1.sortItem.SubItems.Count, Sw1.sortItem.SubItems(Sw1.sortColumn).Text, "")
+                Text2 = If(Sw2.sortColumn < Sw2.sortItem.SubItems.Count, Sw2.sortItem.SubItems(Sw2.sortColumn).Text, "")
                 ' A ColType that matches none of the first three branches is compared as numbers.
                 If ColType = ctString.cDateTime Then
                     '// Variable in DateTime umwandeln und vergleichen

@@ -97,6 +97,11 @@ Public Class ListviewTests
         Assert.Equal({"c", "b", "d", "a"}, Column("Name"))
         list.TableSort("Name DESC")
         Assert.Equal({"d", "c", "b", "a"}, Column("Name"))
+        list.AddRow("e")
+        list.SortColumn(1, True)
+        Assert.Equal("e", list.Cellget("Name", 0))
+        Assert.ThrowsAny(Of Exception)(Sub() list.SortColumn(2, True))
+        Assert.Equal(Cursors.Default, Cursor.Current)
     End Sub
 
     <Fact>
