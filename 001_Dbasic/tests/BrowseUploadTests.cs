@@ -169,7 +169,8 @@ class Cut(DTPHandler):
     first = [True]
     def enable_receiving(self, type, cmd):
         DTPHandler.enable_receiving(self, type, cmd)
-        if Cut.first.pop() if Cut.first else False:
+        if Cut.first:
+            Cut.first.pop()
             self.socket.setsockopt(socket.SOL_SOCKET, socket.SO_LINGER, struct.pack('ii', 1, 0))
             self.close()
 users = DummyAuthorizer()
