@@ -695,9 +695,12 @@ Public Class Listview : Implements IDisposable
             sortColumn = iColumn
         End Sub
 
+        ''' <summary>
+        ''' A row with fewer cells than columns reads an empty cell past its last one.
+        ''' </summary>
         Private ReadOnly Property Text() As String
             Get
-                Return sortItem.SubItems(sortColumn).Text
+                Return If(sortColumn < sortItem.SubItems.Count, sortItem.SubItems(sortColumn).Text, "")
             End Get
         End Property
 
@@ -721,9 +724,8 @@ Public Class Listview : Implements IDisposable
 
                 Dim Sw1 As SortWrapper = CType(x, SortWrapper)
                 Dim Sw2 As SortWrapper = CType(y, SortWrapper)
-                ' A row with fewer cells than columns reads an empty cell past its last one.
-                Text1 = If(Sw1.sortColumn < Sw1.sortItem.SubItems.Count, Sw1.sortItem.SubItems(Sw1.sortColumn).Text, "")
-                Text2 = If(Sw2.sortColumn < Sw2.sortItem.SubItems.Count, Sw2.sortItem.SubItems(Sw2.sortColumn).Text, "")
+                Text1 = Sw1.Text
+                Text2 = Sw2.Text
                 ' A ColType that matches none of the first three branches is compared as numbers.
                 If ColType = ctString.cDateTime Then
                     '// Variable in DateTime umwandeln und vergleichen
