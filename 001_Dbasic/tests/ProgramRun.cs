@@ -15,7 +15,7 @@ namespace DbasicTests
 	// The run ends by closing the main form.
 	public class ProgramRun
 	{
-		public static readonly string Folder = AppDomain.CurrentDomain.BaseDirectory;
+		public static readonly string Folder = Path.GetDirectoryName(typeof(b4p).Assembly.Location);
 		public readonly List<string> Messages = new List<string>();
 		public b4p Program;
 
