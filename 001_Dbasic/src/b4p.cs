@@ -563,20 +563,23 @@ private string _sett_close()
 		}
 		else
 		{
-			htStreams.Add("c", new CStreamReader(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt")), Encoding.UTF8));
-			var_smpcmd = ((StreamReader)htStreams["c"]).ReadLine();
-			tL = (object)var_smpcmd == null ? "@eof@" : var_smpcmd;
-			while(CompareEqual(tL, "@eof@") == false)
+			if (System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt"))).ToString(cul).ToLower(cul) == "true")
 			{
-				_histlist.Items.Add((object)tL);
+				htStreams.Add("c", new CStreamReader(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt")), Encoding.UTF8));
 				var_smpcmd = ((StreamReader)htStreams["c"]).ReadLine();
 				tL = (object)var_smpcmd == null ? "@eof@" : var_smpcmd;
-			}
-			if (htStreams.Contains("c"))
-			{
-				((IStream)htStreams["c"]).Close();
-				htStreams.Remove("c");
-				System.GC.Collect();
+				while(CompareEqual(tL, "@eof@") == false)
+				{
+					_histlist.Items.Add((object)tL);
+					var_smpcmd = ((StreamReader)htStreams["c"]).ReadLine();
+					tL = (object)var_smpcmd == null ? "@eof@" : var_smpcmd;
+				}
+				if (htStreams.Contains("c"))
+				{
+					((IStream)htStreams["c"]).Close();
+					htStreams.Remove("c");
+					System.GC.Collect();
+				}
 			}
 			_phist.Top = 0;
 			_phist.Left = 0;

@@ -18,7 +18,10 @@ Public Class fgToolbar
     End Sub
 
     Public Sub AddImage1(ByVal File As String)
-        il.Images.Add(New Bitmap(File))
+        ' The list keeps a copy, so the file's own bitmap is disposed at once and the file is let go.
+        Using bmp As New Bitmap(File)
+            il.Images.Add(New Bitmap(bmp))
+        End Using
     End Sub
 
     Public Sub AddImage2(ByVal image As System.Drawing.Image)
