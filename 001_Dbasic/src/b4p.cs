@@ -203,7 +203,7 @@ namespace Dbasic
 			string var_sip = "";
 			string var_iport = "";
 			string var_sportstring = "";
-			string var_ternary = "";
+			string var_iportlow = "";
 			string var_iindex = "";
 			try{
 		if (_client.DataAvailable().ToString(cul).ToLower(cul) == "true")
@@ -341,8 +341,8 @@ namespace Dbasic
 							CEnhancedObject.htShemotAzamim.Add(_clientdata, "_clientdata");
 						var_sip = _nthfield(var_sportstring, ",", "1") + "." + _nthfield(var_sportstring, ",", "2") + "." + _nthfield(var_sportstring, ",", "3") + "." + _nthfield(var_sportstring, ",", "4");
 						var_iport = _nthfield(var_sportstring, ",", "5");
-						var_ternary = _nthfield(var_sportstring, ",", "6");
-						var_sportstring = ((var_iport == "" ? 0 : Double.Parse(var_iport, cul)) * 256 + (var_ternary == "" ? 0 : Double.Parse(var_ternary, cul))).ToString(cul);
+						var_iportlow = _nthfield(var_sportstring, ",", "6");
+						var_sportstring = ((var_iport == "" ? 0 : Double.Parse(var_iport, cul)) * 256 + (var_iportlow == "" ? 0 : Double.Parse(var_iportlow, cul))).ToString(cul);
 						_clientdata.Connect(var_sip, (int)(var_sportstring == "" ? 0 : Double.Parse(var_sportstring, cul)));
 						htControls.Remove("_streamdata");
 						_streamdata = new BinaryFile.BinaryFile(_clientdata.GetStream() , bool.Parse("false".ToLower(cul))); 
@@ -419,14 +419,14 @@ namespace Dbasic
 		
 		private string _bupload_click()
 		 {
-			string tErr = "";
+			string var_i = "";
 			int tErrFlag = 0;
 			double tcFor1,tdFor1;
 			try 
 			{
 		if (err_bupload_click > 0)
 		{
-			tErr = localVars[0];
+			var_i = localVars[0];
 			if (err_bupload_click == 1)
 			{
 				err_bupload_click = 0;
@@ -453,12 +453,12 @@ namespace Dbasic
 		{
 			_lstatus.Text = "Архивация...";
 			var_f = new string[(int)_files.Count];
-			tErr = "0";
-			tcFor1 = _files.Count - (double)1;tdFor1 = Double.Parse(tErr, cul);
+			var_i = "0";
+			tcFor1 = _files.Count - (double)1;tdFor1 = Double.Parse(var_i, cul);
 			while(tdFor1 <= tcFor1)
 			{
-				((string[])var_f)[(int)(tErr == "" ? 0 : Double.Parse(tErr, cul))] = _files[(int)(tErr == "" ? 0 : Double.Parse(tErr, cul))].ToString();
-				double p;tErr = (p=++tdFor1).ToString(cul);
+				((string[])var_f)[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))] = _files[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString();
+				double p;var_i = (p=++tdFor1).ToString(cul);
 			}
 			if (System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\temp"))).ToString(cul).ToLower(cul).ToLower(cul) == "true")
 			{
@@ -520,7 +520,7 @@ namespace Dbasic
 				{
 					lastError = e;
 					err_bupload_click=tErrFlag;
-					localVars = new string[1]{tErr};
+					localVars = new string[1]{var_i};
 					return _bupload_click();
 				}
 				ShowError(e, "_bupload_click");
@@ -552,7 +552,7 @@ private string _sett_close()
 }catch(Exception e1){ShowError(e1, "_sett_close"); return "";}
 }private string _mhist_click()
 		 {
-			string var_smpcmd = "";
+			string tMpCmd = "";
 			string tL = "";
 			try{
 		if (_mhist.Checked.ToString(cul).ToLower(cul) == "true")
@@ -566,13 +566,13 @@ private string _sett_close()
 			if (System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt"))).ToString(cul).ToLower(cul) == "true")
 			{
 				htStreams.Add("c", new CStreamReader(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt")), Encoding.UTF8));
-				var_smpcmd = ((StreamReader)htStreams["c"]).ReadLine();
-				tL = (object)var_smpcmd == null ? "@eof@" : var_smpcmd;
+				tMpCmd = ((StreamReader)htStreams["c"]).ReadLine();
+				tL = (object)tMpCmd == null ? "@eof@" : tMpCmd;
 				while(CompareEqual(tL, "@eof@") == false)
 				{
 					_histlist.Items.Add((object)tL);
-					var_smpcmd = ((StreamReader)htStreams["c"]).ReadLine();
-					tL = (object)var_smpcmd == null ? "@eof@" : var_smpcmd;
+					tMpCmd = ((StreamReader)htStreams["c"]).ReadLine();
+					tL = (object)tMpCmd == null ? "@eof@" : tMpCmd;
 				}
 				if (htStreams.Contains("c"))
 				{
@@ -646,7 +646,7 @@ private string _sett_close()
 		 {
 			string tMpCmd = "";
 			string tL = "";
-			string tRd = "";
+			string var_icontrol = "";
 			string var_j = "";
 			string var_i = "";
 			double tcFor1,tdFor1;
@@ -655,20 +655,20 @@ private string _sett_close()
 		if (var_itmp.ToString(cul) == "480")
 		{
 			var_controls = Other.GetControls("");
-			tRd = "0";
-			tcFor1 = ((Array)var_controls).GetLength(0) - (double)1;tdFor1 = Double.Parse(tRd, cul);
+			var_icontrol = "0";
+			tcFor1 = ((Array)var_controls).GetLength(0) - (double)1;tdFor1 = Double.Parse(var_icontrol, cul);
 			while(tdFor1 <= tcFor1)
 			{
 				Boolean tMb1 = false;
-				string tMpCmd1 = Other.ControlType(((string[])var_controls)[(int)(tRd == "" ? 0 : Double.Parse(tRd, cul))]);
+				string tMpCmd1 = Other.ControlType(((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))]);
 				while(true)
 				{
 					if (tMpCmd1 == "ListBox" || tMpCmd1 == "NumUpDown" || tMpCmd1 == "Button" || tMpCmd1 == "TextBox" || tMpCmd1 == "Label" || tMpCmd1 == "ComboBox" || tMpCmd1 == "Panel" || tMpCmd1 == "RadioBtn" || tMpCmd1 == "Table" || tMpCmd1 == "ImageButton" || tMpCmd1 == "CheckBox" || tMpCmd1 == "Image")
 					{
-						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(tRd == "" ? 0 : Double.Parse(tRd, cul))].ToLower(cul)]).Left = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(tRd == "" ? 0 : Double.Parse(tRd, cul))].ToLower(cul)]).Left);
-						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(tRd == "" ? 0 : Double.Parse(tRd, cul))].ToLower(cul)]).Top = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(tRd == "" ? 0 : Double.Parse(tRd, cul))].ToLower(cul)]).Top);
-						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(tRd == "" ? 0 : Double.Parse(tRd, cul))].ToLower(cul)]).Height = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(tRd == "" ? 0 : Double.Parse(tRd, cul))].ToLower(cul)]).Height);
-						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(tRd == "" ? 0 : Double.Parse(tRd, cul))].ToLower(cul)]).Width = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(tRd == "" ? 0 : Double.Parse(tRd, cul))].ToLower(cul)]).Width);
+						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Left = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Left);
+						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Top = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Top);
+						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Height = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Height);
+						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Width = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Width);
 						tMb1 = true;
 						break;
 					}
@@ -676,7 +676,7 @@ private string _sett_close()
 						break;
 					tMpCmd1 = "0";
 				}
-				double p;tRd = (p=++tdFor1).ToString(cul);
+				double p;var_icontrol = (p=++tdFor1).ToString(cul);
 			}
 		}
 		htControls.Remove("_fgfiletext"); 
@@ -940,8 +940,8 @@ private string _sett_close()
 }private string _sendfile()
 		 {
 			string var_bytessent = "";
-			string var_prength = "";
-			string var_expectedunits = "";
+			string var_filelength = "";
+			string var_chunksize = "";
 			string var_percent = "";
 			string tRd = "";
 			try{
@@ -951,20 +951,20 @@ private string _sett_close()
 		htControls.Add("_streamfile", _streamfile);
 		if (!CEnhancedObject.htShemotAzamim.Contains(_streamfile))
 			CEnhancedObject.htShemotAzamim.Add(_streamfile, "_streamfile");
-		var_prength = new System.IO.FileInfo(System.IO.Path.Combine(b4pdir, var_sfilepath)).Length.ToString(cul);
-		if ((var_prength == "" ? 0 : Double.Parse(var_prength, cul)) > (double)100)
+		var_filelength = new System.IO.FileInfo(System.IO.Path.Combine(b4pdir, var_sfilepath)).Length.ToString(cul);
+		if ((var_filelength == "" ? 0 : Double.Parse(var_filelength, cul)) > (double)100)
 		{
-			var_expectedunits = System.Math.Round(((var_prength == "" ? 0 : Double.Parse(var_prength, cul)) / (double)100), 0).ToString(cul);
+			var_chunksize = System.Math.Round(((var_filelength == "" ? 0 : Double.Parse(var_filelength, cul)) / (double)100), 0).ToString(cul);
 		}
 		else
 		{
-			var_expectedunits = "1";
+			var_chunksize = "1";
 		}
-		var_bytearray = new Byte[(int)(var_expectedunits == "" ? 0 : Double.Parse(var_expectedunits, cul))];
+		var_bytearray = new Byte[(int)(var_chunksize == "" ? 0 : Double.Parse(var_chunksize, cul))];
 		var_bytessent = "0";
-		while(((var_bytessent == "" ? 0 : Double.Parse(var_bytessent, cul)) < (var_prength == "" ? 0 : Double.Parse(var_prength, cul))))
+		while(((var_bytessent == "" ? 0 : Double.Parse(var_bytessent, cul)) < (var_filelength == "" ? 0 : Double.Parse(var_filelength, cul))))
 		{
-			tRd = _streamfile.ReadBytes((byte[])var_bytearray, (int)(var_expectedunits == "" ? 0 : Double.Parse(var_expectedunits, cul))).ToString(cul);
+			tRd = _streamfile.ReadBytes((byte[])var_bytearray, (int)(var_chunksize == "" ? 0 : Double.Parse(var_chunksize, cul))).ToString(cul);
 			_streamdata.WriteBytes((byte[])var_bytearray, 0, (int)(tRd == "" ? 0 : Double.Parse(tRd, cul)));
 			var_bytessent = ((var_bytessent == "" ? 0 : Double.Parse(var_bytessent, cul)) + (tRd == "" ? 0 : Double.Parse(tRd, cul))).ToString(cul);
 			var_percent = ((var_percent == "" ? 0 : Double.Parse(var_percent, cul)) + 1).ToString(cul);
@@ -972,7 +972,7 @@ private string _sett_close()
 			{
 				var_percent = "100";
 			}
-			_linfo.Text = System.Math.Round((var_bytessent == "" ? 0 : Double.Parse(var_bytessent, cul)) / 1024, 0).ToString(cul) + "kb/" + System.Math.Round((var_prength == "" ? 0 : Double.Parse(var_prength, cul)) / 1024, 0).ToString(cul) + "kb         " + var_percent + "%";
+			_linfo.Text = System.Math.Round((var_bytessent == "" ? 0 : Double.Parse(var_bytessent, cul)) / 1024, 0).ToString(cul) + "kb/" + System.Math.Round((var_filelength == "" ? 0 : Double.Parse(var_filelength, cul)) / 1024, 0).ToString(cul) + "kb         " + var_percent + "%";
 			_main.Refresh();
 		}
 			return "";
