@@ -206,7 +206,7 @@ namespace Dbasic
 			string var_iportlow = "";
 			string var_iindex = "";
 			try{
-		if (_client.DataAvailable().ToString(cul).ToLower(cul) == "true")
+		if (_client.DataAvailable())
 		{
 			var_bufferbits = new Byte[4096];
 			tRd = _stream.ReadBytes((byte[])var_bufferbits, 4096).ToString(cul);
@@ -230,12 +230,12 @@ namespace Dbasic
 						else
 						{
 							System.Windows.Forms.MessageBox.Show("CONNECT Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
-							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
-							_linfo.Visible = bool.Parse("false".ToLower(cul));
-							_lstatus.Visible = bool.Parse("false".ToLower(cul));
+							_linfo.Visible = false;
+							_lstatus.Visible = false;
 						}
 						tMb1 = true;
 						break;
@@ -251,12 +251,12 @@ namespace Dbasic
 						else
 						{
 							System.Windows.Forms.MessageBox.Show("USER Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
-							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
-							_linfo.Visible = bool.Parse("false".ToLower(cul));
-							_lstatus.Visible = bool.Parse("false".ToLower(cul));
+							_linfo.Visible = false;
+							_lstatus.Visible = false;
 						}
 						tMb1 = true;
 						break;
@@ -280,12 +280,12 @@ namespace Dbasic
 						else
 						{
 							System.Windows.Forms.MessageBox.Show("PASS Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
-							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
-							_linfo.Visible = bool.Parse("false".ToLower(cul));
-							_lstatus.Visible = bool.Parse("false".ToLower(cul));
+							_linfo.Visible = false;
+							_lstatus.Visible = false;
 						}
 						tMb1 = true;
 						break;
@@ -300,12 +300,12 @@ namespace Dbasic
 						else
 						{
 							System.Windows.Forms.MessageBox.Show("CWD Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
-							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
-							_linfo.Visible = bool.Parse("false".ToLower(cul));
-							_lstatus.Visible = bool.Parse("false".ToLower(cul));
+							_linfo.Visible = false;
+							_lstatus.Visible = false;
 						}
 						tMb1 = true;
 						break;
@@ -320,12 +320,12 @@ namespace Dbasic
 						else
 						{
 							System.Windows.Forms.MessageBox.Show("Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
-							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
-							_linfo.Visible = bool.Parse("false".ToLower(cul));
-							_lstatus.Visible = bool.Parse("false".ToLower(cul));
+							_linfo.Visible = false;
+							_lstatus.Visible = false;
 						}
 						tMb1 = true;
 						break;
@@ -345,7 +345,7 @@ namespace Dbasic
 						var_sportstring = ((var_iport == "" ? 0 : Double.Parse(var_iport, cul)) * 256 + (var_iportlow == "" ? 0 : Double.Parse(var_iportlow, cul))).ToString(cul);
 						_clientdata.Connect(var_sip, (int)(var_sportstring == "" ? 0 : Double.Parse(var_sportstring, cul)));
 						htControls.Remove("_streamdata");
-						_streamdata = new BinaryFile.BinaryFile(_clientdata.GetStream() , bool.Parse("false".ToLower(cul))); 
+						_streamdata = new BinaryFile.BinaryFile(_clientdata.GetStream() , false); 
 						htControls.Add("_streamdata", _streamdata);
 						if (!CEnhancedObject.htShemotAzamim.Contains(_streamdata))
 							CEnhancedObject.htShemotAzamim.Add(_streamdata, "_streamdata");
@@ -359,12 +359,12 @@ namespace Dbasic
 						_lstatus.Text = "Загрузка файла...";
 						if (CompareEqual(tR, "150") || CompareEqual(tR, "125"))
 						{
-							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_twait.Enabled = false;
 							if (_sendfile() == "false")
 							{
 								return "";
 							}
-							if (_zipcheck.Checked.ToString(cul).ToLower(cul) == "true")
+							if (_zipcheck.Checked)
 							{
 								_urltext.Text = "http://" + var_slogin + "." + _adrestext.Items[(int)_adrestext.SelectedIndex].ToString().Replace("ftp.", "") + "/" + _foldertext.Text + "/" + _zipname.Text + ".zip";
 								System.IO.File.Delete(System.IO.Path.Combine(b4pdir, (b4pdir + "\\temp")));
@@ -389,13 +389,13 @@ namespace Dbasic
 						else
 						{
 							System.Windows.Forms.MessageBox.Show("STOR Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
-							_twait.Enabled = bool.Parse("false".ToLower(cul));
+							_twait.Enabled = false;
 							_client.Close();
 							_clientdata.Close();
 							_linfo.Text = "";
 							_lstatus.Text = "";
-							_linfo.Visible = bool.Parse("false".ToLower(cul));
-							_lstatus.Visible = bool.Parse("false".ToLower(cul));
+							_linfo.Visible = false;
+							_lstatus.Visible = false;
 						}
 						tMb1 = true;
 						break;
@@ -433,8 +433,8 @@ namespace Dbasic
 				System.Windows.Forms.MessageBox.Show("Неудалось подключиться!", "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
 				_linfo.Text = "";
 				_lstatus.Text = "";
-				_linfo.Visible = bool.Parse("false".ToLower(cul));
-				_lstatus.Visible = bool.Parse("false".ToLower(cul));
+				_linfo.Visible = false;
+				_lstatus.Visible = false;
 				return "";
 			}
 		}
@@ -443,13 +443,13 @@ namespace Dbasic
 			System.Windows.Forms.MessageBox.Show("Выберите файл!", "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
 			return "";
 		}
-		_lstatus.Visible = bool.Parse("true".ToLower(cul));
-		_linfo.Visible = bool.Parse("true".ToLower(cul));
+		_lstatus.Visible = true;
+		_linfo.Visible = true;
 		if (_files.Count > (double)1)
 		{
-			_zipcheck.Checked = bool.Parse("true".ToLower(cul));
+			_zipcheck.Checked = true;
 		}
-		if (_zipcheck.Checked.ToString(cul).ToLower(cul) == "true")
+		if (_zipcheck.Checked)
 		{
 			_lstatus.Text = "Архивация...";
 			var_f = new string[(int)_files.Count];
@@ -460,7 +460,7 @@ namespace Dbasic
 				((string[])var_f)[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))] = _files[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString();
 				double p;var_i = (p=++tdFor1).ToString(cul);
 			}
-			if (System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\temp"))).ToString(cul).ToLower(cul).ToLower(cul) == "true")
+			if (System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\temp"))))
 			{
 				System.IO.File.Delete(System.IO.Path.Combine(b4pdir, (b4pdir + "\\temp")));
 			}
@@ -507,12 +507,12 @@ namespace Dbasic
 		_lstatus.Text = "Соединение...";
 		_client.Connect(_client.GetIP2(_adrestext.Items[(int)_adrestext.SelectedIndex].ToString()), 21);
 		htControls.Remove("_stream");
-		_stream = new BinaryFile.BinaryFile(_client.GetStream() , bool.Parse("false".ToLower(cul))); 
+		_stream = new BinaryFile.BinaryFile(_client.GetStream() , false); 
 		htControls.Add("_stream", _stream);
 		if (!CEnhancedObject.htShemotAzamim.Contains(_stream))
 			CEnhancedObject.htShemotAzamim.Add(_stream, "_stream");
 		var_stage = "CONNECT";
-		_twait.Enabled = bool.Parse("true".ToLower(cul));
+		_twait.Enabled = true;
 			return "";
 }			catch (Exception e)
 			{
@@ -530,7 +530,7 @@ namespace Dbasic
 private string _sett_close()
 		 {
 			try{
-		htStreams.Add("c", new CStreamWriter(System.IO.Path.Combine(b4pdir, (b4pdir + "\\sett.dat")), bool.Parse("false".ToLower(cul)), Encoding.UTF8));
+		htStreams.Add("c", new CStreamWriter(System.IO.Path.Combine(b4pdir, (b4pdir + "\\sett.dat")), false, Encoding.UTF8));
 		((StreamWriter)htStreams["c"]).WriteLine(_logintext.Text);
 		if (_passtext.Text == "YOUR_PASSWORD")
 		{
@@ -555,15 +555,15 @@ private string _sett_close()
 			string tMpCmd = "";
 			string tL = "";
 			try{
-		if (_mhist.Checked.ToString(cul).ToLower(cul) == "true")
+		if (_mhist.Checked)
 		{
-			_phist.Visible = bool.Parse("false".ToLower(cul));
+			_phist.Visible = false;
 			_histlist.Items.Clear();
-			_mhist.Checked = bool.Parse("false".ToLower(cul));
+			_mhist.Checked = false;
 		}
 		else
 		{
-			if (System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt"))).ToString(cul).ToLower(cul) == "true")
+			if (System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt"))))
 			{
 				htStreams.Add("c", new CStreamReader(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt")), Encoding.UTF8));
 				tMpCmd = ((StreamReader)htStreams["c"]).ReadLine();
@@ -583,8 +583,8 @@ private string _sett_close()
 			}
 			_phist.Top = 0;
 			_phist.Left = 0;
-			_phist.Visible = bool.Parse("true".ToLower(cul));
-			_mhist.Checked = bool.Parse("true".ToLower(cul));
+			_phist.Visible = true;
+			_mhist.Checked = true;
 		}
 			return "";
 }catch(Exception e1){ShowError(e1, "_mhist_click"); return "";}
@@ -593,7 +593,7 @@ private string _sett_close()
 			try{
 		if (cPPC.ToLower(cul) == "true")
 		{
-			inputPanel.Enabled = bool.Parse("false".ToLower(cul));
+			inputPanel.Enabled = false;
 			_opendialog("*", "");
 			_browse.show();
 		}
@@ -608,13 +608,13 @@ private string _sett_close()
 }private string _zipcheck_click()
 		 {
 			try{
-		if (_zipname.Enabled.ToString(cul).ToLower(cul) == "true")
+		if (_zipname.Enabled)
 		{
-			_zipname.Enabled = bool.Parse("false".ToLower(cul));
+			_zipname.Enabled = false;
 		}
 		else
 		{
-			_zipname.Enabled = bool.Parse("true".ToLower(cul));
+			_zipname.Enabled = true;
 		}
 			return "";
 }catch(Exception e1){ShowError(e1, "_zipcheck_click"); return "";}
@@ -652,7 +652,7 @@ private string _sett_close()
 			double tcFor1,tdFor1;
 			try{
 		System.Drawing.Rectangle bounds = System.Windows.Forms.Screen.PrimaryScreen.Bounds; int var_itmp = bounds.Width;
-		if (var_itmp.ToString(cul) == "480")
+		if (var_itmp == 480)
 		{
 			var_controls = Other.GetControls("");
 			var_icontrol = "0";
@@ -684,7 +684,7 @@ private string _sett_close()
 		htControls.Add("_fgfiletext", _fgfiletext);
 		if (!CEnhancedObject.htShemotAzamim.Contains(_fgfiletext))
 			CEnhancedObject.htShemotAzamim.Add(_fgfiletext, "_fgfiletext");
-		_fgfiletext.IgnoreKey(bool.Parse("true".ToLower(cul)));
+		_fgfiletext.IgnoreKey(true);
 		htControls.Remove("_hw");
 		_hw = new System.Hardware(); 
 		htControls.Add("_hw", _hw);
@@ -703,7 +703,7 @@ private string _sett_close()
 		_flib.SetPasswordTextBox((System.Windows.Forms.TextBox)CEnhancedObject.GetControlStringOrRef("passtext"));
 		htStreams.Add("c", new CStreamRandom(System.IO.Path.Combine(b4pdir, (b4pdir + "\\img.dat")), System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.ReadWrite));
 		htControls.Remove("_bin");
-		_bin = new BinaryFile.BinaryFile((System.IO.Stream)htStreams["c"] , bool.Parse("false".ToLower(cul))); 
+		_bin = new BinaryFile.BinaryFile((System.IO.Stream)htStreams["c"] , false); 
 		htControls.Add("_bin", _bin);
 		if (!CEnhancedObject.htShemotAzamim.Contains(_bin))
 			CEnhancedObject.htShemotAzamim.Add(_bin, "_bin");
@@ -737,10 +737,10 @@ private string _sett_close()
 		htControls.Add("_fgbrowsetext", _fgbrowsetext);
 		if (!CEnhancedObject.htShemotAzamim.Contains(_fgbrowsetext))
 			CEnhancedObject.htShemotAzamim.Add(_fgbrowsetext, "_fgbrowsetext");
-		_fgbrowsetext.ReadOnly = bool.Parse("true".ToLower(cul));
-		if (System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\sett.dat"))).ToString(cul).ToLower(cul) == "false")
+		_fgbrowsetext.ReadOnly = true;
+		if (!System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\sett.dat"))))
 		{
-			htStreams.Add("c", new CStreamWriter(System.IO.Path.Combine(b4pdir, (b4pdir + "\\sett.dat")), bool.Parse("false".ToLower(cul)), Encoding.UTF8));
+			htStreams.Add("c", new CStreamWriter(System.IO.Path.Combine(b4pdir, (b4pdir + "\\sett.dat")), false, Encoding.UTF8));
 			((StreamWriter)htStreams["c"]).WriteLine(_logintext.Text);
 			((StreamWriter)htStreams["c"]).WriteLine("default");
 			if (htStreams.Contains("c"))
@@ -779,7 +779,7 @@ private string _sett_close()
 			htControls.Add("_fgfilename", _fgfilename);
 			if (!CEnhancedObject.htShemotAzamim.Contains(_fgfilename))
 				CEnhancedObject.htShemotAzamim.Add(_fgfilename, "_fgfilename");
-			_fgfilename.IgnoreKey(bool.Parse("true".ToLower(cul)));
+			_fgfilename.IgnoreKey(true);
 			if (System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width <= (double)240)
 			{
 				htControls.Remove("_fileslist"); 
@@ -788,9 +788,9 @@ private string _sett_close()
 				if (!CEnhancedObject.htShemotAzamim.Contains(_fileslist))
 					CEnhancedObject.htShemotAzamim.Add(_fileslist, "_fileslist");
 				_fileslist.DoubleClick += new System.EventHandler(CEnhancedObject.MetapelEruim);
-				_fileslist.AddColumn("Имя", 140, 0, bool.Parse("true".ToLower(cul)), (int)_cltip.NText);
-				_fileslist.AddColumn("Тип", 40, 0, bool.Parse("true".ToLower(cul)), (int)_cltip.NText);
-				_fileslist.AddColumn("Размер", 60, 0, bool.Parse("true".ToLower(cul)), (int)_cltip.Filesize);
+				_fileslist.AddColumn("Имя", 140, 0, true, (int)_cltip.NText);
+				_fileslist.AddColumn("Тип", 40, 0, true, (int)_cltip.NText);
+				_fileslist.AddColumn("Размер", 60, 0, true, (int)_cltip.Filesize);
 			}
 			else
 			{
@@ -800,18 +800,18 @@ private string _sett_close()
 				if (!CEnhancedObject.htShemotAzamim.Contains(_fileslist))
 					CEnhancedObject.htShemotAzamim.Add(_fileslist, "_fileslist");
 				_fileslist.DoubleClick += new System.EventHandler(CEnhancedObject.MetapelEruim);
-				_fileslist.AddColumn("Имя", 280, 0, bool.Parse("true".ToLower(cul)), (int)_cltip.NText);
-				_fileslist.AddColumn("Тип", 80, 0, bool.Parse("true".ToLower(cul)), (int)_cltip.NText);
-				_fileslist.AddColumn("Размер", 120, 0, bool.Parse("true".ToLower(cul)), (int)_cltip.Filesize);
+				_fileslist.AddColumn("Имя", 280, 0, true, (int)_cltip.NText);
+				_fileslist.AddColumn("Тип", 80, 0, true, (int)_cltip.NText);
+				_fileslist.AddColumn("Размер", 120, 0, true, (int)_cltip.Filesize);
 			}
-			_fileslist.CheckBoxes = bool.Parse("true".ToLower(cul));
-			_fileslist.FullRowSelect = bool.Parse("true".ToLower(cul));
+			_fileslist.CheckBoxes = true;
+			_fileslist.FullRowSelect = true;
 			_fileslist.BackColor = System.Drawing.Color.FromArgb(-1);
 			_fileslist.ImageListSmall = _fgil.Value;
 		}
 		_adrestext.SelectedIndex = 0;
 		_main.show();
-		_flib.MinimizeBox = bool.Parse("true".ToLower(cul));
+		_flib.MinimizeBox = true;
 			return "";
 }catch(Exception e1){ShowError(e1, "_app_start"); return "";}
 }private string _mexit_click()
@@ -825,15 +825,15 @@ private string _sett_close()
 			try{
 		_histlist.Items.Clear();
 		System.IO.File.Delete(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt")));
-		htStreams.Add("c", new CStreamWriter(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt")), bool.Parse("false".ToLower(cul)), Encoding.UTF8));
+		htStreams.Add("c", new CStreamWriter(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt")), false, Encoding.UTF8));
 		if (htStreams.Contains("c"))
 		{
 			((IStream)htStreams["c"]).Close();
 			htStreams.Remove("c");
 			System.GC.Collect();
 		}
-		_phist.Visible = bool.Parse("false".ToLower(cul));
-		_mhist.Checked = bool.Parse("false".ToLower(cul));
+		_phist.Visible = false;
+		_mhist.Checked = false;
 			return "";
 }catch(Exception e1){ShowError(e1, "_bhistclear_click"); return "";}
 }private string _mbselect_click()
@@ -848,7 +848,7 @@ private string _sett_close()
 		tcFor1 = _fileslist.RowCount - (double)1;tdFor1 = Double.Parse(var_i, cul);
 		while(tdFor1 <= tcFor1)
 		{
-			if (_fileslist.CheckedRow((int)(var_i == "" ? 0 : Double.Parse(var_i, cul))).ToString(cul).ToLower(cul) == "true")
+			if (_fileslist.CheckedRow((int)(var_i == "" ? 0 : Double.Parse(var_i, cul))))
 			{
 				if (_fileslist.Cellget("Тип", (int)(var_i == "" ? 0 : Double.Parse(var_i, cul))) != "DIR")
 				{
@@ -869,8 +869,8 @@ private string _sett_close()
 		 {
 			try{
 		_histlist.Items.Clear();
-		_phist.Visible = bool.Parse("false".ToLower(cul));
-		_mhist.Checked = bool.Parse("false".ToLower(cul));
+		_phist.Visible = false;
+		_mhist.Checked = false;
 			return "";
 }catch(Exception e1){ShowError(e1, "_bhistclose_click"); return "";}
 }private string _opendialog(string var_pattern, string var_path)
@@ -912,7 +912,7 @@ private string _sett_close()
 		tcFor1 = _al1.Count - (double)1;tdFor1 = Double.Parse(var_i, cul);
 		while(tdFor1 <= tcFor1)
 		{
-			if (System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()).IndexOf(".", 0).ToString(cul) == "-1")
+			if (System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()).IndexOf(".", 0) == -1)
 			{
 				((string[])var_row)[0] = System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString());
 				((string[])var_row)[1] = "";
@@ -947,7 +947,7 @@ private string _sett_close()
 			try{
 		htStreams.Add("f1", new CStreamRandom(System.IO.Path.Combine(b4pdir, var_sfilepath), System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.ReadWrite));
 		htControls.Remove("_streamfile");
-		_streamfile = new BinaryFile.BinaryFile((System.IO.Stream)htStreams["f1"] , bool.Parse("false".ToLower(cul))); 
+		_streamfile = new BinaryFile.BinaryFile((System.IO.Stream)htStreams["f1"] , false); 
 		htControls.Add("_streamfile", _streamfile);
 		if (!CEnhancedObject.htShemotAzamim.Contains(_streamfile))
 			CEnhancedObject.htShemotAzamim.Add(_streamfile, "_streamfile");
@@ -986,8 +986,8 @@ finally{
 		}
 		_linfo.Text = "";
 		_lstatus.Text = "";
-		_linfo.Visible = bool.Parse("false".ToLower(cul));
-		_lstatus.Visible = bool.Parse("false".ToLower(cul));
+		_linfo.Visible = false;
+		_lstatus.Visible = false;
 		_client.Close();
 		_clientdata.Close();
 }
