@@ -229,7 +229,7 @@ namespace Dbasic
 						}
 						else
 						{
-							System.Windows.Forms.MessageBox.Show("CONNECT Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
+							System.Windows.Forms.MessageBox.Show("CONNECT Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1);
 							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
@@ -250,7 +250,7 @@ namespace Dbasic
 						}
 						else
 						{
-							System.Windows.Forms.MessageBox.Show("USER Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
+							System.Windows.Forms.MessageBox.Show("USER Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1);
 							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
@@ -279,7 +279,7 @@ namespace Dbasic
 						}
 						else
 						{
-							System.Windows.Forms.MessageBox.Show("PASS Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
+							System.Windows.Forms.MessageBox.Show("PASS Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1);
 							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
@@ -299,7 +299,7 @@ namespace Dbasic
 						}
 						else
 						{
-							System.Windows.Forms.MessageBox.Show("CWD Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
+							System.Windows.Forms.MessageBox.Show("CWD Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1);
 							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
@@ -319,7 +319,7 @@ namespace Dbasic
 						}
 						else
 						{
-							System.Windows.Forms.MessageBox.Show("Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
+							System.Windows.Forms.MessageBox.Show("Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1);
 							_twait.Enabled = false;
 							_client.Close();
 							_linfo.Text = "";
@@ -366,12 +366,12 @@ namespace Dbasic
 							}
 							if (_zipcheck.Checked)
 							{
-								_urltext.Text = "http://" + var_slogin + "." + _adrestext.Items[(int)_adrestext.SelectedIndex].ToString().Replace("ftp.", "") + "/" + _foldertext.Text + "/" + _zipname.Text + ".zip";
+								_urltext.Text = "http://" + var_slogin + "." + _adrestext.Items[_adrestext.SelectedIndex].ToString().Replace("ftp.", "") + "/" + _foldertext.Text + "/" + _zipname.Text + ".zip";
 								System.IO.File.Delete(System.IO.Path.Combine(b4pdir, (b4pdir + "\\temp")));
 							}
 							else
 							{
-								_urltext.Text = "http://" + var_slogin + "." + _adrestext.Items[(int)_adrestext.SelectedIndex].ToString().Replace("ftp.", "") + "/" + _foldertext.Text + "/" + System.IO.Path.GetFileName(_files[(int)(var_iindex == "" ? 0 : Double.Parse(var_iindex, cul))].ToString());
+								_urltext.Text = "http://" + var_slogin + "." + _adrestext.Items[_adrestext.SelectedIndex].ToString().Replace("ftp.", "") + "/" + _foldertext.Text + "/" + System.IO.Path.GetFileName(_files[(int)(var_iindex == "" ? 0 : Double.Parse(var_iindex, cul))].ToString());
 							}
 							htStreams.Add("c", new CStreamWriter(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt")), true, Encoding.UTF8));
 							((StreamWriter)htStreams["c"]).WriteLine(_urltext.Text);
@@ -388,7 +388,7 @@ namespace Dbasic
 						}
 						else
 						{
-							System.Windows.Forms.MessageBox.Show("STOR Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
+							System.Windows.Forms.MessageBox.Show("STOR Error: " + tMpCmd + "\r" + tL, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1);
 							_twait.Enabled = false;
 							_client.Close();
 							_clientdata.Close();
@@ -430,7 +430,7 @@ namespace Dbasic
 			if (err_bupload_click == 1)
 			{
 				err_bupload_click = 0;
-				System.Windows.Forms.MessageBox.Show("Неудалось подключиться!", "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
+				System.Windows.Forms.MessageBox.Show("Неудалось подключиться!", "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1);
 				_linfo.Text = "";
 				_lstatus.Text = "";
 				_linfo.Visible = false;
@@ -440,25 +440,25 @@ namespace Dbasic
 		}
 		if (_filetext.Text == "")
 		{
-			System.Windows.Forms.MessageBox.Show("Выберите файл!", "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
+			System.Windows.Forms.MessageBox.Show("Выберите файл!", "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1);
 			return "";
 		}
 		_lstatus.Visible = true;
 		_linfo.Visible = true;
-		if (_files.Count > (double)1)
+		if (_files.Count > 1)
 		{
 			_zipcheck.Checked = true;
 		}
 		if (_zipcheck.Checked)
 		{
 			_lstatus.Text = "Архивация...";
-			var_f = new string[(int)_files.Count];
+			var_f = new string[_files.Count];
 			var_i = "0";
-			tcFor1 = _files.Count - (double)1;tdFor1 = Double.Parse(var_i, cul);
+			tcFor1 = _files.Count - 1;tdFor1 = Double.Parse(var_i, cul);
 			while(tdFor1 <= tcFor1)
 			{
 				((string[])var_f)[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))] = _files[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString();
-				double p;var_i = (p=++tdFor1).ToString(cul);
+				var_i = (++tdFor1).ToString(cul);
 			}
 			if (System.IO.File.Exists(System.IO.Path.Combine(b4pdir, (b4pdir + "\\temp"))))
 			{
@@ -505,7 +505,7 @@ namespace Dbasic
 		}
 
 		_lstatus.Text = "Соединение...";
-		_client.Connect(_client.GetIP2(_adrestext.Items[(int)_adrestext.SelectedIndex].ToString()), 21);
+		_client.Connect(_client.GetIP2(_adrestext.Items[_adrestext.SelectedIndex].ToString()), 21);
 		htControls.Remove("_stream");
 		_stream = new BinaryFile.BinaryFile(_client.GetStream() , false); 
 		htControls.Add("_stream", _stream);
@@ -567,12 +567,12 @@ private string _sett_close()
 			{
 				htStreams.Add("c", new CStreamReader(System.IO.Path.Combine(b4pdir, (b4pdir + "\\history.txt")), Encoding.UTF8));
 				tMpCmd = ((StreamReader)htStreams["c"]).ReadLine();
-				tL = (object)tMpCmd == null ? "@eof@" : tMpCmd;
+				tL = tMpCmd == null ? "@eof@" : tMpCmd;
 				while(CompareEqual(tL, "@eof@") == false)
 				{
-					_histlist.Items.Add((object)tL);
+					_histlist.Items.Add(tL);
 					tMpCmd = ((StreamReader)htStreams["c"]).ReadLine();
-					tL = (object)tMpCmd == null ? "@eof@" : tMpCmd;
+					tL = tMpCmd == null ? "@eof@" : tMpCmd;
 				}
 				if (htStreams.Contains("c"))
 				{
@@ -621,14 +621,14 @@ private string _sett_close()
 }private string _fileslist_doubleclick()
 		 {
 			try{
-		if (_fileslist.Cellget("Имя", (int)_fileslist.SelectedRow) == "...")
+		if (_fileslist.Cellget("Имя", _fileslist.SelectedRow) == "...")
 		{
 			_bdirup_click();
 			return "";
 		}
-		if (_fileslist.Cellget("Тип", (int)_fileslist.SelectedRow) == "DIR")
+		if (_fileslist.Cellget("Тип", _fileslist.SelectedRow) == "DIR")
 		{
-			_opendialog("*", _browsetext.Text + _fileslist.Cellget("Имя", (int)_fileslist.SelectedRow));
+			_opendialog("*", _browsetext.Text + _fileslist.Cellget("Имя", _fileslist.SelectedRow));
 		}
 			return "";
 }catch(Exception e1){ShowError(e1, "_fileslist_doubleclick"); return "";}
@@ -651,12 +651,12 @@ private string _sett_close()
 			string var_i = "";
 			double tcFor1,tdFor1;
 			try{
-		System.Drawing.Rectangle bounds = System.Windows.Forms.Screen.PrimaryScreen.Bounds; int var_itmp = bounds.Width;
+		int var_itmp = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width;
 		if (var_itmp == 480)
 		{
 			var_controls = Other.GetControls("");
 			var_icontrol = "0";
-			tcFor1 = ((Array)var_controls).GetLength(0) - (double)1;tdFor1 = Double.Parse(var_icontrol, cul);
+			tcFor1 = ((Array)var_controls).GetLength(0) - 1;tdFor1 = Double.Parse(var_icontrol, cul);
 			while(tdFor1 <= tcFor1)
 			{
 				Boolean tMb1 = false;
@@ -665,10 +665,10 @@ private string _sett_close()
 				{
 					if (tMpCmd1 == "ListBox" || tMpCmd1 == "NumUpDown" || tMpCmd1 == "Button" || tMpCmd1 == "TextBox" || tMpCmd1 == "Label" || tMpCmd1 == "ComboBox" || tMpCmd1 == "Panel" || tMpCmd1 == "RadioBtn" || tMpCmd1 == "Table" || tMpCmd1 == "ImageButton" || tMpCmd1 == "CheckBox" || tMpCmd1 == "Image")
 					{
-						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Left = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Left);
-						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Top = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Top);
-						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Height = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Height);
-						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Width = (int)(2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Width);
+						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Left = 2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Left;
+						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Top = 2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Top;
+						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Height = 2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Height;
+						((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Width = 2 * ((System.Windows.Forms.Control)htControls["_" + ((string[])var_controls)[(int)(var_icontrol == "" ? 0 : Double.Parse(var_icontrol, cul))].ToLower(cul)]).Width;
 						tMb1 = true;
 						break;
 					}
@@ -676,7 +676,7 @@ private string _sett_close()
 						break;
 					tMpCmd1 = "0";
 				}
-				double p;var_icontrol = (p=++tdFor1).ToString(cul);
+				var_icontrol = (++tdFor1).ToString(cul);
 			}
 		}
 		htControls.Remove("_fgfiletext"); 
@@ -712,8 +712,8 @@ private string _sett_close()
 		tcFor1 = (var_i == "" ? 0 : Double.Parse(var_i, cul));tdFor1 = Double.Parse(var_j, cul);
 		while(tdFor1 <= tcFor1)
 		{
-			_il1.Add((object)Other.GetBitmapFromString(_bin.RetrieveImage()));
-			double p;var_j = (p=++tdFor1).ToString(cul);
+			_il1.Add(Other.GetBitmapFromString(_bin.RetrieveImage()));
+			var_j = (++tdFor1).ToString(cul);
 		}
 		if (htStreams.Contains("c"))
 		{
@@ -752,9 +752,9 @@ private string _sett_close()
 		}
 		htStreams.Add("c", new CStreamReader(System.IO.Path.Combine(b4pdir, (b4pdir + "\\sett.dat")), Encoding.UTF8));
 		tMpCmd = ((StreamReader)htStreams["c"]).ReadLine();
-		var_slogin = (object)tMpCmd == null ? "@eof@" : tMpCmd;
+		var_slogin = tMpCmd == null ? "@eof@" : tMpCmd;
 		tL = ((StreamReader)htStreams["c"]).ReadLine();
-		var_spass = (object)tL == null ? "@eof@" : tL;
+		var_spass = tL == null ? "@eof@" : tL;
 		if (CompareEqual(var_spass, "default"))
 		{
 			var_spass = "YOUR_PASSWORD";
@@ -780,7 +780,7 @@ private string _sett_close()
 			if (!CEnhancedObject.htShemotAzamim.Contains(_fgfilename))
 				CEnhancedObject.htShemotAzamim.Add(_fgfilename, "_fgfilename");
 			_fgfilename.IgnoreKey(true);
-			if (System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width <= (double)240)
+			if (System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width <= 240)
 			{
 				htControls.Remove("_fileslist"); 
 				_fileslist = new Listview.Listview.Listview(CEnhancedObject.GetControlStringOrRef("browse") , 0, 20, 240, 250); 
@@ -788,9 +788,9 @@ private string _sett_close()
 				if (!CEnhancedObject.htShemotAzamim.Contains(_fileslist))
 					CEnhancedObject.htShemotAzamim.Add(_fileslist, "_fileslist");
 				_fileslist.DoubleClick += new System.EventHandler(CEnhancedObject.MetapelEruim);
-				_fileslist.AddColumn("Имя", 140, 0, true, (int)_cltip.NText);
-				_fileslist.AddColumn("Тип", 40, 0, true, (int)_cltip.NText);
-				_fileslist.AddColumn("Размер", 60, 0, true, (int)_cltip.Filesize);
+				_fileslist.AddColumn("Имя", 140, 0, true, _cltip.NText);
+				_fileslist.AddColumn("Тип", 40, 0, true, _cltip.NText);
+				_fileslist.AddColumn("Размер", 60, 0, true, _cltip.Filesize);
 			}
 			else
 			{
@@ -800,9 +800,9 @@ private string _sett_close()
 				if (!CEnhancedObject.htShemotAzamim.Contains(_fileslist))
 					CEnhancedObject.htShemotAzamim.Add(_fileslist, "_fileslist");
 				_fileslist.DoubleClick += new System.EventHandler(CEnhancedObject.MetapelEruim);
-				_fileslist.AddColumn("Имя", 280, 0, true, (int)_cltip.NText);
-				_fileslist.AddColumn("Тип", 80, 0, true, (int)_cltip.NText);
-				_fileslist.AddColumn("Размер", 120, 0, true, (int)_cltip.Filesize);
+				_fileslist.AddColumn("Имя", 280, 0, true, _cltip.NText);
+				_fileslist.AddColumn("Тип", 80, 0, true, _cltip.NText);
+				_fileslist.AddColumn("Размер", 120, 0, true, _cltip.Filesize);
 			}
 			_fileslist.CheckBoxes = true;
 			_fileslist.FullRowSelect = true;
@@ -845,7 +845,7 @@ private string _sett_close()
 		_filetext.Text = "";
 		_urltext.Text = "";
 		var_i = "0";
-		tcFor1 = _fileslist.RowCount - (double)1;tdFor1 = Double.Parse(var_i, cul);
+		tcFor1 = _fileslist.RowCount - 1;tdFor1 = Double.Parse(var_i, cul);
 		while(tdFor1 <= tcFor1)
 		{
 			if (_fileslist.CheckedRow((int)(var_i == "" ? 0 : Double.Parse(var_i, cul))))
@@ -857,10 +857,10 @@ private string _sett_close()
 				}
 				else
 				{
-					System.Windows.Forms.MessageBox.Show("Загрузка папок пока невозможна!", "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1).ToString(cul);
+					System.Windows.Forms.MessageBox.Show("Загрузка папок пока невозможна!", "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button1);
 				}
 			}
-			double p;var_i = (p=++tdFor1).ToString(cul);
+			var_i = (++tdFor1).ToString(cul);
 		}
 		_browse.close();
 			return "";
@@ -887,7 +887,7 @@ private string _sett_close()
 		}
 		_al1.Clear();
 		_fileslist.RemoveAllRows();
-		Other.DirSearch("_al1", _browsetext.Text, "*").ToString(cul);
+		Other.DirSearch("_al1", _browsetext.Text, "*");
 		((string[])var_row)[0] = "...";
 		((string[])var_row)[1] = "";
 		((string[])var_row)[2] = "";
@@ -895,7 +895,7 @@ private string _sett_close()
 		_fileslist.AddRow((string[])var_row);
 		_fileslist.ImageIndex(0);
 		var_i = "0";
-		tcFor1 = _al1.Count - (double)1;tdFor1 = Double.Parse(var_i, cul);
+		tcFor1 = _al1.Count - 1;tdFor1 = Double.Parse(var_i, cul);
 		while(tdFor1 <= tcFor1)
 		{
 			((string[])var_row)[0] = System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString());
@@ -903,13 +903,13 @@ private string _sett_close()
 			((string[])var_row)[2] = "";
 			_fgil.ImgAdd((System.Drawing.Image)_il1[1]);
 			_fileslist.AddRow((string[])var_row);
-			_fileslist.ImageIndex((int)(_fileslist.RowCount - (double)1));
-			double p;var_i = (p=++tdFor1).ToString(cul);
+			_fileslist.ImageIndex(_fileslist.RowCount - 1);
+			var_i = (++tdFor1).ToString(cul);
 		}
 		_al1.Clear();
-		Other.FileSearch("_al1", _browsetext.Text, var_pattern).ToString(cul);
+		Other.FileSearch("_al1", _browsetext.Text, var_pattern);
 		var_i = "0";
-		tcFor1 = _al1.Count - (double)1;tdFor1 = Double.Parse(var_i, cul);
+		tcFor1 = _al1.Count - 1;tdFor1 = Double.Parse(var_i, cul);
 		while(tdFor1 <= tcFor1)
 		{
 			if (System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()).IndexOf(".", 0) == -1)
@@ -919,14 +919,14 @@ private string _sett_close()
 			}
 			else
 			{
-				((string[])var_row)[0] = Other.SubString(System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()), 0, (int)System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()).IndexOf(".", 0));
-				((string[])var_row)[1] = System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()).Remove(0, (int)(System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()).IndexOf(".", 0) + (double)1));
+				((string[])var_row)[0] = Other.SubString(System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()), 0, System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()).IndexOf(".", 0));
+				((string[])var_row)[1] = System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()).Remove(0, System.IO.Path.GetFileName(_al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString()).IndexOf(".", 0) + 1);
 			}
 			((string[])var_row)[2] = System.Math.Round(((double)new System.IO.FileInfo(System.IO.Path.Combine(b4pdir, _al1[(int)(var_i == "" ? 0 : Double.Parse(var_i, cul))].ToString())).Length / 1024), 0).ToString(cul) + "kb";
 			_fgil.ImgAdd((System.Drawing.Image)_il1[2]);
 			_fileslist.AddRow((string[])var_row);
-			_fileslist.ImageIndex((int)(_fileslist.RowCount - (double)1));
-			double p;var_i = (p=++tdFor1).ToString(cul);
+			_fileslist.ImageIndex(_fileslist.RowCount - 1);
+			var_i = (++tdFor1).ToString(cul);
 		}
 		_browse.show();
 			return "";
@@ -952,9 +952,9 @@ private string _sett_close()
 		if (!CEnhancedObject.htShemotAzamim.Contains(_streamfile))
 			CEnhancedObject.htShemotAzamim.Add(_streamfile, "_streamfile");
 		var_filelength = new System.IO.FileInfo(System.IO.Path.Combine(b4pdir, var_sfilepath)).Length.ToString(cul);
-		if ((var_filelength == "" ? 0 : Double.Parse(var_filelength, cul)) > (double)100)
+		if ((var_filelength == "" ? 0 : Double.Parse(var_filelength, cul)) > 100)
 		{
-			var_chunksize = System.Math.Round(((var_filelength == "" ? 0 : Double.Parse(var_filelength, cul)) / (double)100), 0).ToString(cul);
+			var_chunksize = System.Math.Round(((var_filelength == "" ? 0 : Double.Parse(var_filelength, cul)) / 100), 0).ToString(cul);
 		}
 		else
 		{
@@ -968,7 +968,7 @@ private string _sett_close()
 			_streamdata.WriteBytes((byte[])var_bytearray, 0, (int)(tRd == "" ? 0 : Double.Parse(tRd, cul)));
 			var_bytessent = ((var_bytessent == "" ? 0 : Double.Parse(var_bytessent, cul)) + (tRd == "" ? 0 : Double.Parse(tRd, cul))).ToString(cul);
 			var_percent = ((var_percent == "" ? 0 : Double.Parse(var_percent, cul)) + 1).ToString(cul);
-			if ((var_percent == "" ? 0 : Double.Parse(var_percent, cul)) > (double)100)
+			if ((var_percent == "" ? 0 : Double.Parse(var_percent, cul)) > 100)
 			{
 				var_percent = "100";
 			}
