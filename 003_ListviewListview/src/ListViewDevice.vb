@@ -57,33 +57,29 @@ Public Class LvSysImageList
 
 
     Public Function GetSystemIconSmall(ByVal file As String) As Icon
-        Dim result As IntPtr
         Dim fi As New SHFILEINFO()
-        result = SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_SMALLICON)
+        SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_SMALLICON)
         GetSystemIconSmall = Icon.FromHandle(fi.hIcon).Clone()
         DestroyIcon(fi.hIcon)
     End Function
 
     Public Function GetSystemIconLarge(ByVal file As String) As Icon
-        Dim result As IntPtr
         Dim fi As New SHFILEINFO()
-        result = SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_LARGEICON)
+        SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_LARGEICON)
         GetSystemIconLarge = Icon.FromHandle(fi.hIcon).Clone()
         DestroyIcon(fi.hIcon)
     End Function
 
     Public Function GetSystemIconSmallSelected(ByVal file As String) As Icon
-        Dim result As IntPtr
         Dim fi As New SHFILEINFO()
-        result = SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_SMALLICON Or SHGFI_SELECTICON)
+        SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_SMALLICON Or SHGFI_SELECTICON)
         GetSystemIconSmallSelected = Icon.FromHandle(fi.hIcon).Clone()
         DestroyIcon(fi.hIcon)
     End Function
 
     Public Function GetSystemIconLargeSelected(ByVal file As String) As Icon
-        Dim result As IntPtr
         Dim fi As New SHFILEINFO()
-        result = SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_LARGEICON Or SHGFI_SELECTICON)
+        SHGetFileInfo(file, 0, fi, CType(Marshal.SizeOf(fi), UInt32), SHGFI_ICON Or SHGFI_LARGEICON Or SHGFI_SELECTICON)
         GetSystemIconLargeSelected = Icon.FromHandle(fi.hIcon).Clone()
         DestroyIcon(fi.hIcon)
     End Function

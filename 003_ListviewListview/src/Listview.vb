@@ -115,7 +115,7 @@ Public Class Listview : Implements IDisposable
         Next
         Try
             If selectnummer = 0 Or LvItem.Index = -1 Then
-                Dim t As Listview = CType(sender, Listview)
+                Exit Sub
             End If
 
             ' The event is raised inside the Try, so an exception thrown by a handler is caught
@@ -137,7 +137,7 @@ Public Class Listview : Implements IDisposable
         Dim strs As String
         Dim strZeile() As String
         Dim i, ii, p As Integer
-        Dim x As New StreamReader(Filename, System.Text.Encoding.UTF8)
+        Dim reader As New StreamReader(Filename, System.Text.Encoding.UTF8)
         ' Chr(34) is the double quote used to spot quoted fields.
         Dim c As Char = Chr(34)
 
@@ -148,7 +148,7 @@ Public Class Listview : Implements IDisposable
             If HeaderExist Then
                 ' With HeaderExist the first line is always consumed as the header, even when
                 ' CreateColumns is False.
-                strs = x.ReadLine
+                strs = reader.ReadLine
                 If CreateColumns Then
                     '// Spalten hinzufügen
                     strZeile = strs.Split(Separator)
@@ -163,7 +163,7 @@ Public Class Listview : Implements IDisposable
             LV.BeginUpdate()
             ' An empty line still splits into one empty piece and adds a row with an empty first cell.
             Do
-                strs = x.ReadLine
+                strs = reader.ReadLine
                 '// eingelesene Zeile in strings auftrennen
                 If strs IsNot Nothing Then
                     strZeile = strs.Split(Separator)
@@ -207,7 +207,7 @@ Public Class Listview : Implements IDisposable
 
             Loop Until strs Is Nothing
         Finally
-            x.Close()
+            reader.Close()
 
             ' Shading runs before EndUpdate, so the list repaints once with the final colors.
             ZeileEinfarben(Color1, Color2)
@@ -619,11 +619,7 @@ Public Class Listview : Implements IDisposable
         End If
         CursorBusy(False)
 
-        If selecteditem > 0 Then
-            selecteditem = selecteditem
-        Else
-            selecteditem = 0
-        End If
+        If selecteditem < 0 Then selecteditem = 0
 
     End Sub
 
@@ -650,7 +646,7 @@ Public Class Listview : Implements IDisposable
 
     Private Sub ZeileEinfarben(ByVal Farbe1 As Color _
                                , ByVal Farbe2 As Color)
-        Dim LvItem As ListViewItem = New ListViewItem
+        Dim LvItem As ListViewItem
         Dim UseColor As Boolean
         '// kleine Hilfsfunktion: Zeilen einfärben
         For Each LvItem In LV.Items
@@ -720,20 +716,20 @@ Public Class Listview : Implements IDisposable
                 Dim Text1, Text2 As String
                 Dim Zahl1, Zahl2 As Double
                 Dim Val As Integer = 0
-                Dim ctString As New ColumnType
+                Dim Types As New ColumnType
 
                 Dim Sw1 As SortWrapper = CType(x, SortWrapper)
                 Dim Sw2 As SortWrapper = CType(y, SortWrapper)
                 Text1 = Sw1.Text
                 Text2 = Sw2.Text
                 ' A ColType that matches none of the first three branches is compared as numbers.
-                If ColType = ctString.cDateTime Then
+                If ColType = Types.cDateTime Then
                     '// Variable in DateTime umwandeln und vergleichen
                     Return CDate(Text1).CompareTo(CDate(Text2)) * IIf(ascending = True, 1, -1)
-                ElseIf ColType = ctString.NText Then
+                ElseIf ColType = Types.NText Then
                     ' String.CompareTo uses the current culture's rules for case and accents.
                     Return Text1.CompareTo(Text2) * IIf(ascending = True, 1, -1)
-                ElseIf ColType = ctString.Filesize Then
+                ElseIf ColType = Types.Filesize Then
                     '// erstmal die Multi. auf die Filesize
                     Dim StringText1 As String = Text1.ToUpper
                     Dim StringText2 As String = Text2.ToUpper
@@ -984,19 +980,14 @@ Public Class Listview : Implements IDisposable
 #Region " Kopf- Datensatz- Daten"
 
     Public Function Cellget(ByVal ColName As String, ByVal RowNumber As Integer) As String
-        Dim item As ListViewItem = New ListViewItem
-        Dim val As String = ""
-        item = LV.Items.Item(RowNumber)
+        Dim item As ListViewItem = LV.Items.Item(RowNumber)
         ' The column is found by name, ignoring case. The row index must be valid.
-        val = item.SubItems(ColNumber(ColName)).Text
-
-        Return val
+        Return item.SubItems(ColNumber(ColName)).Text
     End Function
 
     Public Sub Cellset(ByVal ColName As String _
                        , ByVal RowNumber As Integer, ByVal Celle As String)
-        Dim item As ListViewItem = New ListViewItem
-        item = LV.Items.Item(RowNumber)
+        Dim item As ListViewItem = LV.Items.Item(RowNumber)
         item.SubItems(ColNumber(ColName)).Text = Celle
     End Sub
 
