@@ -7,8 +7,7 @@ Public Class fgInputBox
     Public Function Input(ByVal Prompt As String, ByVal Titel As String, ByVal DefaultString As String) As String
         ' InputBox returns an empty string on Cancel, so Cancel cannot be told apart from empty
         ' input.
-        Dim strInput As String = InputBox(Prompt, Titel, DefaultString)
-        Return strInput
+        Return InputBox(Prompt, Titel, DefaultString)
     End Function
 
 End Class

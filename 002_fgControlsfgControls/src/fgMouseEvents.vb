@@ -1,4 +1,4 @@
-Partial Public Class fgMouseEvents
+Public Class fgMouseEvents
     Implements IDisposable
 
     Public Event MouseDown As EventHandler
@@ -49,8 +49,7 @@ Partial Public Class fgMouseEvents
         MousPosY = e.Y
         ' The control moves by the cursor's offset from the grab point. With Left 100, e.X 30 and
         ' pt.X 10, the new Left is 120.
-        Dim pt2 As New Point(Ctrl.Left + e.X - pt.X, Ctrl.Top + e.Y - pt.Y)
-        Ctrl.Location = pt2
+        Ctrl.Location = New Point(Ctrl.Left + e.X - pt.X, Ctrl.Top + e.Y - pt.Y)
         RaiseEvent MouseMove(fgMouseMove, Nothing)
     End Sub
 
@@ -66,10 +65,10 @@ Partial Public Class fgMouseEvents
     Private Sub Ctrl_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Ctrl.Paint
         ' The size is reduced by 1 because DrawRectangle covers Width+1 pixels. This keeps the
         ' right and bottom edges visible.
-        Dim form As New Rectangle(0, 0, Ctrl.Width - 1, Ctrl.Height - 1)
+        Dim border As New Rectangle(0, 0, Ctrl.Width - 1, Ctrl.Height - 1)
         If xBorder Then
             Using pen As New Pen(Color.Black, 1)
-                e.Graphics.DrawRectangle(pen, form)
+                e.Graphics.DrawRectangle(pen, border)
             End Using
         End If
     End Sub

@@ -171,7 +171,7 @@ Public Class fgSystemIo
         Next
         If bSubFolder = True Then
             For Each oSubDir In oDir.GetDirectories
-                If bSubFolder = True Then Rekursiv(oSubDir, bSubFolder)
+                Rekursiv(oSubDir, bSubFolder)
             Next
         End If
     End Sub
